@@ -9,7 +9,7 @@ Public Class GTHelp
         If HelpPage > 3 Then HelpPage = 1
         If HelpPage < 1 Then HelpPage = 1
 
-        HelpPicture.Image = Image.FromFile(Path.GetDirectoryName(Application.ExecutablePath) & "\Help" & HelpPage.ToString & ".png")
+        HelpPicture.Image = Image.FromFile(Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), "Help" & HelpPage.ToString & ".png"))
 
         Select Case HelpPage
             Case 1

@@ -131,7 +131,7 @@ Public Class GTProjectile
 
                 If playSound Then
                     ' The last argument shrinks with the multiplier: 0.5 at 1, 0.25 at 2.
-                    PlaySound("multishot", own.X, own.Y, 0.95, 0.5 / damageMultiplier)
+                    Globals.PlaySound("multishot", own.X, own.Y, 0.95, 0.5 / damageMultiplier)
                 End If
 
                 Return Nothing
@@ -153,7 +153,7 @@ Public Class GTProjectile
                 End If
 
                 If playSound Then
-                    PlaySound("hookshot", own.X, own.Y, 0.95, 0.5)
+                    Globals.PlaySound("hookshot", own.X, own.Y, 0.95, 0.5)
                 End If
             Case WEAPON_TYPE.SMOKE
                 projToFire = New GTProjectile(SPRITE_TYPE.PRIMITIVE_CIRCLE)
@@ -255,7 +255,7 @@ Public Class GTProjectile
                     own.ShotCooldown = 15
                 End If
                 If playSound Then
-                    PlaySound("normalshot", own.X, own.Y, 0.95, 0.5 / damageMultiplier)
+                    Globals.PlaySound("normalshot", own.X, own.Y, 0.95, 0.5 / damageMultiplier)
                 End If
             Case WEAPON_TYPE.ICE_SHOT
                 projToFire = New GTProjectile(SPRITE_TYPE.PRIMITIVE_CIRCLE)
@@ -268,7 +268,7 @@ Public Class GTProjectile
                     own.ShotCooldown = 14
                 End If
                 If playSound Then
-                    PlaySound("iceshot", own.X, own.Y, 0.8075, 0.5 / damageMultiplier)
+                    Globals.PlaySound("iceshot", own.X, own.Y, 0.8075, 0.5 / damageMultiplier)
                 End If
             Case WEAPON_TYPE.FIRE_SHOT
                 projToFire = New GTProjectile(SPRITE_TYPE.PRIMITIVE_CIRCLE)
@@ -282,7 +282,7 @@ Public Class GTProjectile
                     own.ShotCooldown = 15
                 End If
                 If playSound Then
-                    PlaySound("fireshot", own.X, own.Y, 0.95, 0.5 / damageMultiplier)
+                    Globals.PlaySound("fireshot", own.X, own.Y, 0.95, 0.5 / damageMultiplier)
                 End If
             Case WEAPON_TYPE.ELECTRIC_SHOT
                 projToFire = New GTProjectile(SPRITE_TYPE.PRIMITIVE_CIRCLE)
@@ -301,7 +301,7 @@ Public Class GTProjectile
                 End If
 
                 If playSound Then
-                    PlaySound("electricshot", own.X, own.Y, 0.95, 0.5 / (damageMultiplier))
+                    Globals.PlaySound("electricshot", own.X, own.Y, 0.95, 0.5 / (damageMultiplier))
                 End If
             Case WEAPON_TYPE.MISSILE
 
@@ -314,7 +314,7 @@ Public Class GTProjectile
                     own.ShotCooldown = 40
                 End If
                 If playSound Then
-                    PlaySound("missileshot", own.X, own.Y, 0.95, 0.5)
+                    Globals.PlaySound("missileshot", own.X, own.Y, 0.95, 0.5)
                 End If
             Case WEAPON_TYPE.SUPERMISSILE
                 projToFire = New GTProjectile(SPRITE_TYPE.FULL, "missile")
@@ -326,7 +326,7 @@ Public Class GTProjectile
                     own.ShotCooldown = 75
                 End If
                 If playSound Then
-                    PlaySound("supermissileshot", own.X, own.Y, 0.95, 0.5)
+                    Globals.PlaySound("supermissileshot", own.X, own.Y, 0.95, 0.5)
                 End If
             Case WEAPON_TYPE.BOMB
                 projToFire = New GTProjectile(SPRITE_TYPE.FULL, "bomb")
@@ -340,7 +340,7 @@ Public Class GTProjectile
                     own.ShotCooldown = 30
                 End If
                 If playSound Then
-                    PlaySound("placebomb", own.X, own.Y, 0.95, 0.5)
+                    Globals.PlaySound("placebomb", own.X, own.Y, 0.95, 0.5)
                 End If
 
             Case WEAPON_TYPE.SUPERBOMB
@@ -354,7 +354,7 @@ Public Class GTProjectile
                     own.ShotCooldown = 3 * 35
                 End If
                 If playSound Then
-                    PlaySound("placebomb", own.X, own.Y, 0.95, 0.5)
+                    Globals.PlaySound("placebomb", own.X, own.Y, 0.95, 0.5)
                 End If
             Case WEAPON_TYPE.GRENADE
                 projToFire = New GTProjectile(SPRITE_TYPE.FULL, "grenade")
@@ -368,7 +368,7 @@ Public Class GTProjectile
                 End If
 
                 If playSound Then
-                    PlaySound("throw", own.X, own.Y, 0.95, 0.5)
+                    Globals.PlaySound("throw", own.X, own.Y, 0.95, 0.5)
                 End If
             Case WEAPON_TYPE.SUPERGRENADE
                 projToFire = New GTProjectile(SPRITE_TYPE.FULL, "grenade")
@@ -382,7 +382,7 @@ Public Class GTProjectile
                 End If
 
                 If playSound Then
-                    PlaySound("throw", own.X, own.Y, 0.95, 0.5)
+                    Globals.PlaySound("throw", own.X, own.Y, 0.95, 0.5)
                 End If
         End Select
 

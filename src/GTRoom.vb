@@ -61,15 +61,15 @@ Public Class GTRoom
             ' Columns run from X to X + SizeX inclusive, because Rand.Next excludes its upper
             ' bound. With X = 10 and SizeX = 5, that is columns 10 to 15. Only X gets the
             ' half-sprite offset.
-            obj.X = Rand.Next(X, X + SizeX + 1) * gTSize + obj.Sprite.TotalSizeX / 2
-            obj.Y = Rand.Next(Y, Y + SizeY + 1) * gTSize
+            obj.X = Rand.Next(X, X + SizeX + 1) * TILE_SIZE + obj.Sprite.TotalSizeX / 2
+            obj.Y = Rand.Next(Y, Y + SizeY + 1) * TILE_SIZE
             ' A spot is rejected if its own tile or any of its four neighbours is flagged
             ' BLOCK_AI.
             If sector.GetTile(obj.X, obj.Y).Flags = TILE_FLAG.BLOCK_AI Then Continue Do
-            If sector.GetTile(obj.X - gTSize, obj.Y).Flags = TILE_FLAG.BLOCK_AI Then Continue Do
-            If sector.GetTile(obj.X + gTSize, obj.Y).Flags = TILE_FLAG.BLOCK_AI Then Continue Do
-            If sector.GetTile(obj.X, obj.Y - gTSize).Flags = TILE_FLAG.BLOCK_AI Then Continue Do
-            If sector.GetTile(obj.X, obj.Y + gTSize).Flags = TILE_FLAG.BLOCK_AI Then Continue Do
+            If sector.GetTile(obj.X - TILE_SIZE, obj.Y).Flags = TILE_FLAG.BLOCK_AI Then Continue Do
+            If sector.GetTile(obj.X + TILE_SIZE, obj.Y).Flags = TILE_FLAG.BLOCK_AI Then Continue Do
+            If sector.GetTile(obj.X, obj.Y - TILE_SIZE).Flags = TILE_FLAG.BLOCK_AI Then Continue Do
+            If sector.GetTile(obj.X, obj.Y + TILE_SIZE).Flags = TILE_FLAG.BLOCK_AI Then Continue Do
 
             If obj.Movement = MOVEMENT_TYPE.FIXED Then
                 'special case for fixed movement objects such as turret
@@ -96,8 +96,8 @@ Public Class GTRoom
                                 obj.Sprite.Rotation = 270
                         End Select
                         If tile.Type <> TILE_TYPE.SOLID And tile.Flags <> TILE_FLAG.SECTOR_CHANGING Then
-                            obj.X = tile.MyX * gTSize + obj.Sprite.TotalSizeX / 2
-                            obj.Y = tile.MyY * gTSize + obj.Sprite.TotalSizeY / 2
+                            obj.X = tile.MyX * TILE_SIZE + obj.Sprite.TotalSizeX / 2
+                            obj.Y = tile.MyY * TILE_SIZE + obj.Sprite.TotalSizeY / 2
                             ' If the chosen spot leaves the feathered room or overlaps another
                             ' actor, a fresh random spot is drawn.
                             If InRoom(obj, sector, True) = False Then
@@ -126,10 +126,10 @@ Public Class GTRoom
                         ' solid tile found below them. If none is found, the loop tries again.
                         Dim yToUse As GTTile = sector.GetBlockInLOS(obj.X, obj.GetBoundries(BOUNDRY.BOTTOM), _
                                                                     obj.X, obj.GetBoundries(BOUNDRY.BOTTOM) + 100, _
-                                                                    gTSize * 17, TypeOf obj Is GTItem)
+                                                                    TILE_SIZE * 17, TypeOf obj Is GTItem)
                         If yToUse Is Nothing = False AndAlso yToUse.Type = TILE_TYPE.SOLID Then
                             ' This rests the object's bottom edge on top of that tile.
-                            obj.Y = yToUse.MyY * gTSize - obj.Sprite.TotalSizeY / 2
+                            obj.Y = yToUse.MyY * TILE_SIZE - obj.Sprite.TotalSizeY / 2
                             Exit Do
                         End If
                     Case Else
@@ -149,8 +149,8 @@ Done:
         If featherEdges = True Then val = 1
         ' A room that isn't in the sector's AllRooms contains nothing.
         If Not forSector.AllRooms.Contains(Me) Then Return False
-        If XX >= (X + val) * gTSize And XX <= (X + SizeX - val) * gTSize And _
-           YY >= (Y + val) * gTSize And YY <= (Y + SizeY - val) * gTSize Then
+        If XX >= (X + val) * TILE_SIZE And XX <= (X + SizeX - val) * TILE_SIZE And _
+           YY >= (Y + val) * TILE_SIZE And YY <= (Y + SizeY - val) * TILE_SIZE Then
             Return True
         End If
         Return False

@@ -27,6 +27,31 @@ Public Class GTSector
     Public RemoveObjects As List(Of GTObject), RemoveActors As List(Of GTActor), RemoveProjectiles As List(Of GTProjectile), FrozenActors As List(Of GTActor), ProjectilesToAdd As List(Of GTProjectile), ActorsToAdd As List(Of GTActor), RemoveItems As List(Of GTItem), FrozenObjects As List(Of GTObject)
     Public SongUsed As Integer
     ''' <summary>
+    ''' An empty sector: a grid of default tiles, empty lists, and its own tile palette, background,
+    ''' colours and song.
+    ''' </summary>
+    Sub New()
+        Tiles = New GTTile(150, 150) {}
+        For i As Integer = 0 To 150
+            For j As Integer = 0 To 150
+                Tiles(i, j) = New GTTile(i, j)
+            Next
+        Next
+        AllRooms = New List(Of GTRoom)
+        AllItems = New List(Of GTItem)
+        PrepareLists()
+        BasicFloor = New GTTile(TILE_TEMPLATE.GROUND)
+        PlatformTile = New GTTile(TILE_TEMPLATE.GROUND)
+        SpikedTile = New GTTile(TILE_TEMPLATE.SPIKES)
+        SectorGrassTile = New GTTile(TILE_TEMPLATE.GRASS)
+        SectorGrass2Tile = New GTTile(TILE_TEMPLATE.GRASS2)
+        BGTile = New GTTile(TILE_TEMPLATE.GROUND)
+        BGTile2 = New GTTile(TILE_TEMPLATE.GROUND)
+        BackColor = Color.Lerp(Color.Black, BGTile.Tint, 0.25)
+        RockColor = BasicFloor.Tint
+        SongUsed = Rand.Next(0, NORMAL_SONG_COUNT)
+    End Sub
+    ''' <summary>
     ''' Lists marked NonSerialized come back as Nothing after deserialization, so this must run
     ''' before the sector is used again. AllItems is not created here.
     ''' </summary>

@@ -446,7 +446,7 @@ Module Globals
 
     Public Function LoadImages(ByVal relative_directory As String) As Integer
         LoadedImages.Clear()
-        Dim currentDir As String = Path.GetDirectoryName(Application.ExecutablePath) & "\" & relative_directory & "\"
+        Dim currentDir As String = Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), relative_directory)
         Dim gif, png As String
         For Each gif In Directory.GetFiles(currentDir, "*.gif")
             LoadedImages.Add(New GTImage(gif))
