@@ -22,6 +22,15 @@ Public Class DBPanel
         oldMouseY = e.Y
     End Sub
 
+    'The cross shows while the mouse is over the canvas; the game reads that as being focused
+    Protected Overrides Sub OnMouseEnter(ByVal e As System.EventArgs)
+        System.Windows.Forms.Cursor.Current = Me.Cursor
+    End Sub
+
+    Protected Overrides Sub OnMouseLeave(ByVal e As System.EventArgs)
+        System.Windows.Forms.Cursor.Current = Nothing
+    End Sub
+
     Protected Overrides Function IsInputKey(keyData As System.Windows.Forms.Keys) As Boolean
         Return True
     End Function
