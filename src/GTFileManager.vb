@@ -193,12 +193,12 @@ Public Class GTFileManager
         LoadingStatus(True, "Loading World...")
 
         Dim fileName As String = saveDir & name & ".player"
-        If File.Exists(fileName) = False Then MsgBox("Player file (" & fileName & ") does not exist!", vbOKOnly, "File Not Found") : Exit Sub
+        If File.Exists(fileName) = False Then LoadingStatus(False) : MsgBox("Player file (" & fileName & ") does not exist!", vbOKOnly, "File Not Found") : Exit Sub
 
         Dim inStream As FileStream = New FileStream(fileName, FileMode.Open)
 
         GentrieveGame.LoadedWorld = LoadWorld(name)
-        If GentrieveGame.LoadedWorld Is Nothing Then MsgBox("World directory (" & name & ") does not exist!", vbOKOnly, "Directory Not Found") : Exit Sub
+        If GentrieveGame.LoadedWorld Is Nothing Then inStream.Close() : LoadingStatus(False) : MsgBox("World directory (" & name & ") does not exist!", vbOKOnly, "Directory Not Found") : Exit Sub
         LoadingStatus(True, "Loading Player...")
         GentrieveGame.PlayerActor = BinarySaver.Deserialize(inStream)
         GentrieveGame.LoadedSector = GentrieveGame.LoadedWorld.SectorForRoom(GentrieveGame.LoadedWorld.StartingRoom)

@@ -94,6 +94,8 @@ Public Class Gentrieve_Startup
             Me.Hide()
             ' Only the bare file name is passed, with its folder and .player extension dropped.
             GentrieveGame.GameSaver.LoadGame(IO.Path.GetFileNameWithoutExtension(OpenFileDiag.FileName))
+            ' A failed load leaves no player: back to the menu.
+            If GentrieveGame.PlayerActor Is Nothing Then Me.Show() : Exit Sub
             GentrieveGame.StartGame(False)
         End If
     End Sub
