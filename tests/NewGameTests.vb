@@ -1,5 +1,6 @@
 Imports System.Windows.Forms
 
+<Collection("Game")>
 Public Class NewGameTests
     <Fact>
     Public Sub GeneratedWorldGivesEachItemARoomAndPutsThePlayerAtTheHomePortal()
@@ -59,6 +60,9 @@ Public Class NewGameTests
                 Assert.Equal(60, Game.PlayerStartHealth)
                 dialog.MyCancelButton.PerformClick()
                 Assert.False(dialog.Visible)
+                Dim menu As Gentrieve_Startup = Gentrieve.My.MyProject.Forms.Gentrieve_Startup
+                Assert.True(menu.Visible And menu.Enabled)
+                menu.Hide()
             End Sub)
     End Sub
 End Class

@@ -1,5 +1,6 @@
 Imports Gentrieve.Globals
 
+<Collection("Game")>
 Public Class StartupTests
     <Fact>
     Public Sub ControlsFileIsWrittenAndReadBackInTheSameSlots()
