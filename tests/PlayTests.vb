@@ -203,6 +203,39 @@ Public Class PlayTests
     End Sub
 
     <Fact>
+    Public Sub BossRoomLocksItsDoorsUntilTheLastBossDropsItsItem()
+        GameThread.Run(
+            Sub()
+                Dim player As GTActor = StartWorld("boss")
+                Dim boss As GTRoom = Game.LoadedWorld.AllSectors.SelectMany(Function(s) s.AllRooms).First(Function(r) r.BossItemReward <> ITEM_TYPE.NONE)
+                Dim reward As ITEM_TYPE = boss.BossItemReward
+                Dim index As Integer = Game.LoadedWorld.AllSectors.IndexOf(Game.LoadedWorld.SectorForRoom(boss))
+                Dim centreX As Double = (boss.X + boss.SizeX / 2) * 50, centreY As Double = (boss.Y + boss.SizeY / 2) * 50
+                If index = 0 Then
+                    player.X = centreX : player.Y = centreY
+                Else
+                    Game.MoveToNewSector(index, centreX, centreY)
+                End If
+                Game.UpdateCamera()
+                Assert.Same(boss, Game.LoadedSector.CurrentRoom)
+                Dim doors = boss.RoomDoors.Where(Function(d) Not d.IsPortal).ToList()
+                Assert.All(doors, Sub(d) Assert.NotNull(d.LockedTiles))
+                Assert.All(doors.SelectMany(Function(d) d.LockedTiles), Sub(t) Assert.Equal(WEAPON_TYPE.NONE, t.Destruction))
+
+                Dim bosses = Game.LoadedSector.AllActors.Where(Function(a) a IsNot player AndAlso Not a.Sprite.IgnoreState AndAlso boss.InRoom(a.X, a.Y, Game.LoadedSector)).ToList()
+                Assert.Equal(boss.EnemyMaxCount, bosses.Count)
+                For Each enemy In bosses
+                    Assert.DoesNotContain(Game.LoadedSector.AllItems, Function(i) i.Type = reward)
+                    enemy.Damage(9999999)
+                    Game.LoadedSector.ExpungeObjects()
+                Next
+                Assert.Contains(Game.LoadedSector.AllItems, Function(i) i.Type = reward)
+                Assert.True(boss.WasBossRoom)
+                Assert.All(doors, Sub(d) Assert.Null(d.LockedTiles))
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ShieldsSoakHitsAboveTheirThreshold()
         GameThread.Run(
             Sub()
