@@ -1,23 +1,33 @@
-Imports Gentrieve.Globals
-
 <Collection("Game")>
 Public Class StartupTests
     <Fact>
-    Public Sub ControlsFileIsWrittenAndReadBackInTheSameSlots()
+    Public Sub MenuReadsTheSavedControlsFileOrSetsTheDefaultKeys()
         GameThread.Run(
             Sub()
-                Dim menu As New Gentrieve_Startup()
-                menu.ControlsFile = Path.Combine(SaveRoot, "controls.dat")
+                Dim controlsFile As String = Path.Combine(SaveRoot, "controls.dat")
                 Directory.CreateDirectory(SaveRoot)
+                If File.Exists(controlsFile) Then File.Delete(controlsFile)
                 For i As Integer = 0 To CUSTOM_KEY_COUNT - 1
                     CustomKey(i) = 100 + i
                 Next
-                menu.SaveControls()
+                Dim firstStart As New Gentrieve_Startup() With {.ControlsFile = controlsFile}
+                firstStart.Show()
+                Assert.Equal(87, CustomKey(CUSTOM_KEY.JUMP))
+                Assert.Equal(77, CustomKey(CUSTOM_KEY.TOGGLE_MAP))
+                Assert.False(File.Exists(controlsFile))
+
+                For i As Integer = 0 To CUSTOM_KEY_COUNT - 1
+                    CustomKey(i) = 100 + i
+                Next
+                firstStart.SaveControls()
+                firstStart.Close()
                 SetDefaultKeys()
-                GetType(Gentrieve_Startup).GetMethod("LoadControls", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(menu, Nothing)
+                Dim nextStart As New Gentrieve_Startup() With {.ControlsFile = controlsFile}
+                nextStart.Show()
                 For i As Integer = 0 To CUSTOM_KEY_COUNT - 1
                     Assert.Equal(100 + i, CustomKey(i))
                 Next
+                nextStart.Close()
             End Sub)
     End Sub
 End Class
