@@ -170,7 +170,12 @@ Namespace Microsoft.Xna.Framework.Graphics
             Dim key As Integer = (CInt(tint.A) << 24) Or (CInt(tint.R) << 16) Or (CInt(tint.G) << 8) Or tint.B
             Dim result As System.Drawing.Bitmap = Nothing
             If _tinted.TryGetValue(key, result) Then Return result
-            If _tinted.Count > 256 Then _tinted.Clear()
+            If _tinted.Count > 256 Then
+                For Each old In _tinted.Values
+                    old.Dispose()
+                Next
+                _tinted.Clear()
+            End If
             Dim matrix As New ColorMatrix()
             matrix.Matrix00 = tint.R / 255.0F : matrix.Matrix11 = tint.G / 255.0F
             matrix.Matrix22 = tint.B / 255.0F : matrix.Matrix33 = tint.A / 255.0F
