@@ -117,6 +117,8 @@ Public Class CustomControlForm
 
     'sends you to the download location for JoyToKey
     Private Sub LinkLabel1_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked
-        System.Diagnostics.Process.Start("https://downloads.example/Gentrieve/jtk374en.zip")
+        Dim address As String = "https://downloads.example/Gentrieve/jtk374en.zip"
+        'on Unix the address goes to the desktop's opener
+        If Environment.OSVersion.Platform = PlatformID.Unix Then System.Diagnostics.Process.Start("xdg-open", address) Else System.Diagnostics.Process.Start(address)
     End Sub
 End Class

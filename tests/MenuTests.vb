@@ -47,6 +47,34 @@ Public Class MenuTests
     End Sub
 
     <Fact>
+    Public Sub JoyToKeyLinkHandsItsAddressToTheDesktopOpener()
+        Dim openerDir As String = Path.Combine(SaveRoot, "opener")
+        Dim handed As String = Path.Combine(openerDir, "handed.txt")
+        Directory.CreateDirectory(openerDir)
+        Dim opener As String = Path.Combine(openerDir, "xdg-open")
+        File.WriteAllText(opener, "#!/bin/sh" & vbLf & "printf '%s' ""$*"" > """ & handed & """.part && mv """ & handed & ".part"" """ & handed & """" & vbLf)
+        Process.Start(New ProcessStartInfo("chmod", "+x """ & opener & """") With {.UseShellExecute = False}).WaitForExit()
+        Dim oldPath As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", openerDir & Path.PathSeparator & oldPath)
+        Try
+            GameThread.Run(
+                Sub()
+                    Dim keysForm As CustomControlForm = Gentrieve.My.MyProject.Forms.CustomControlForm
+                    keysForm.Show()
+                    GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(keysForm.LinkLabel1, {New LinkLabelLinkClickedEventArgs(keysForm.LinkLabel1.Links(0))})
+                    Assert.True(keysForm.Visible)
+                End Sub)
+            Dim waited As Diagnostics.Stopwatch = Diagnostics.Stopwatch.StartNew()
+            Do Until File.Exists(handed) OrElse waited.Elapsed.TotalSeconds > 10
+                Threading.Thread.Sleep(50)
+            Loop
+            Assert.Equal("https://downloads.example/Gentrieve/jtk374en.zip", File.ReadAllText(handed))
+        Finally
+            Environment.SetEnvironmentVariable("PATH", oldPath)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub HelpPagesStepForwardRoundAndStopAtTheFirst()
         GameThread.Run(
             Sub()
