@@ -77,4 +77,23 @@ Public Class SaveLoadTests
                 Assert.False(Gentrieve.My.MyProject.Forms.LoadingScreen.Visible)
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub ClosingTheGameWindowSavesThePlayerAndShowsTheMenu()
+        GameThread.Run(
+            Sub()
+                Dim menu As Gentrieve_Startup = Gentrieve.My.MyProject.Forms.Gentrieve_Startup
+                menu.ControlsFile = Path.Combine(SaveRoot, "closing-keys.dat")
+                StartWorld("closing")
+                Dim playerFile As String = Path.Combine(SaveRoot, "closing.player")
+                If File.Exists(playerFile) Then File.Delete(playerFile)
+                menu.Hide()
+                Game.Show()
+                Game.Close()
+                Assert.True(File.Exists(playerFile))
+                Assert.False(Game.Visible)
+                Assert.True(menu.Visible)
+                menu.Hide()
+            End Sub)
+    End Sub
 End Class

@@ -30,4 +30,24 @@ Public Class StartupTests
                 nextStart.Close()
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub RefreshRateQuestionSetsTheFrameWaitOrTheDisplayTo60Hz()
+        GameThread.Run(
+            Sub()
+                Dim display As Microsoft.Xna.Framework.Graphics.DisplayMode = Globals.GraphicsDevice.DisplayMode
+                Dim oldWait As Integer = WaitFrame
+                display.RefreshRate = 75
+                Try
+                    Assert.Equal("Refresh Rate Setting", AnswerMessageBox(AddressOf CheckRefreshRate, Windows.Forms.DialogResult.No))
+                    Assert.Equal(4, WaitFrame)
+                    Assert.Equal(75, Globals.GraphicsDevice.DisplayMode.RefreshRate)
+                    Assert.Equal("Refresh Rate Setting", AnswerMessageBox(AddressOf CheckRefreshRate, Windows.Forms.DialogResult.Yes))
+                    Assert.Equal(60, Globals.GraphicsDevice.DisplayMode.RefreshRate)
+                Finally
+                    display.RefreshRate = 60
+                    WaitFrame = oldWait
+                End Try
+            End Sub)
+    End Sub
 End Class
