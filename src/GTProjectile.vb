@@ -79,15 +79,16 @@ Public Class GTProjectile
         Dim projToFire As GTProjectile = Nothing
 
         Dim Bouncy As Boolean
+        Dim weapon As WEAPON_TYPE = useAbility.ProvidesWeapon
         ' Bouncy electric shots use the electric case with BOUNCING movement. Type is later taken
-        ' from ProvidesWeapon, so on a hit they zap like ELECTRIC_SHOT.
-        If useAbility.ProvidesWeapon = WEAPON_TYPE.BOUNCY_ELECTRIC_SHOT Then
+        ' from weapon, so on a hit they zap like ELECTRIC_SHOT; the ability keeps its own type.
+        If weapon = WEAPON_TYPE.BOUNCY_ELECTRIC_SHOT Then
             Bouncy = True
-            useAbility.ProvidesWeapon = WEAPON_TYPE.ELECTRIC_SHOT
+            weapon = WEAPON_TYPE.ELECTRIC_SHOT
         End If
 
         Dim Speed As Double
-        Select Case useAbility.ProvidesWeapon
+        Select Case weapon
             ' Dash throws the owner instead of spawning a projectile. Ammo has already been taken.
             Case WEAPON_TYPE.DASH
                 If own IsNot Nothing Then
@@ -388,7 +389,7 @@ Public Class GTProjectile
 
         projToFire.Owner = own
         projToFire.Target = trgt
-        projToFire.Type = useAbility.ProvidesWeapon
+        projToFire.Type = weapon
         ' Type is set after the bouncy rewrite, so the tint and hit effect follow ELECTRIC_SHOT.
         projToFire.Sprite.Tint = GTSprite.GetWeaponTintColor(projToFire.Type)
 

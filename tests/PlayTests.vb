@@ -36,6 +36,11 @@ Public Class PlayTests
                 Game.ManageEndGame()
                 Assert.Equal(timer - 1, Game.EndGameTimer)
                 Assert.Contains("Destruction in", Game.SectorLabel.Text)
+                ' Its explosions throw four electric shots, every one of them bouncing.
+                Game.LoadedSector.ProjectilesToAdd.Clear()
+                GTProjectile.CauseExplosion(player.X, player.Y, 4, 1, WEAPON_TYPE.BOUNCY_ELECTRIC_SHOT)
+                Assert.Equal(4, Game.LoadedSector.ProjectilesToAdd.Count)
+                Assert.All(Game.LoadedSector.ProjectilesToAdd, Sub(p) Assert.Equal(MOVEMENT_TYPE.BOUNCING, p.Movement))
 
                 player.HandleTileFlags(NoTiles(), New List(Of GTTile) From {Game.LoadedWorld.PortalTile}, NoTiles(), NoTiles())
                 Assert.StartsWith("You have successfully retrieved the generator!", Message.GTMsg.Text)
@@ -220,7 +225,13 @@ Public Class PlayTests
                 Assert.Same(boss, Game.LoadedSector.CurrentRoom)
                 Dim doors = boss.RoomDoors.Where(Function(d) Not d.IsPortal).ToList()
                 Assert.All(doors, Sub(d) Assert.NotNull(d.LockedTiles))
-                Assert.All(doors.SelectMany(Function(d) d.LockedTiles), Sub(t) Assert.Equal(WEAPON_TYPE.NONE, t.Destruction))
+                Dim lockedTiles = doors.SelectMany(Function(d) d.LockedTiles).ToList()
+                Assert.NotEmpty(lockedTiles)
+                Assert.All(lockedTiles, Sub(t) Assert.Equal(WEAPON_TYPE.NONE, t.Destruction))
+                ' Coming back into the room, as after leaving it by the teleporter, locks its doors again.
+                For Each d In boss.RoomDoors
+                    d.LockDoor()
+                Next
 
                 Dim bosses = Game.LoadedSector.AllActors.Where(Function(a) a IsNot player AndAlso Not a.Sprite.IgnoreState AndAlso boss.InRoom(a.X, a.Y, Game.LoadedSector)).ToList()
                 Assert.Equal(boss.EnemyMaxCount, bosses.Count)
@@ -232,6 +243,7 @@ Public Class PlayTests
                 Assert.Contains(Game.LoadedSector.AllItems, Function(i) i.Type = reward)
                 Assert.True(boss.WasBossRoom)
                 Assert.All(doors, Sub(d) Assert.Null(d.LockedTiles))
+                Assert.All(lockedTiles, Sub(t) Assert.NotEqual(WEAPON_TYPE.NONE, t.Destruction))
             End Sub)
     End Sub
 
