@@ -92,12 +92,12 @@ Public Class GTRoomPassage
         Return Tiles
     End Function
     ''' <summary>
-    ''' Only the first non-NONE destruction is remembered, so locking twice keeps the original. One
-    ''' value is restored to every tile.
+    ''' Only the first non-NONE destruction is remembered, and a second lock keeps the first lock's
+    ''' tiles, so locking twice keeps the original. One value is restored to every tile.
     ''' </summary>
     Public Sub LockDoor()
 
-        LockedTiles = GetDoorTiles()
+        If LockedTiles Is Nothing Then LockedTiles = GetDoorTiles()
 
 
         Select Case IsPortal
