@@ -1,6 +1,7 @@
 ''' <summary>
-''' Setup dialog for a new run. ResetNewGame must run before it is shown, since it fills
-''' allPossibleItems and the checklist that the other handlers index into.
+''' Setup dialog for a new run. ResetNewGame must run right after Show, once Load has kept the
+''' starting layout and before any handler runs, since it fills allPossibleItems and the checklist
+''' that the other handlers index into.
 ''' </summary>
 Public Class NewGame
     Public generateTheseItems As List(Of ITEM_TYPE)
@@ -11,7 +12,7 @@ Public Class NewGame
     Public allPossibleItems As New List(Of ITEM_TYPE)
     Public RandomStartItem As ITEM_TYPE
 
-    Private Sub MyCancelButton_Click(sender As System.Object, e As System.EventArgs) Handles MyCancelButton.Click, MyCancelButton.Click
+    Private Sub MyCancelButton_Click(sender As System.Object, e As System.EventArgs) Handles MyCancelButton.Click
         'go back to startup menu
         Gentrieve_Startup.Show()
         Gentrieve_Startup.Enabled = True
