@@ -840,7 +840,7 @@ Movement:
                     ElseIf a.Sprite.Fade = 0 AndAlso a.CheckCollision(Me) Then   'if hits a character but not the one who cast it
                         If Me.DashThrow = True Then
                             a.Damage(1.25, DAMAGE_EFFECT.NONE)                                                              'the damage should be per second divided by 3/4 (the life of a minor throw)
-                            a.ThrowObject(a.X - Me.XSpeed, a.Y - Me.YSpeed, True)                       'throw the target objects weight
+                            a.ThrowObject(a.X + Me.XSpeed, a.Y + Me.YSpeed, True)                       'throw the target objects weight
                         Else
                             ' Damage grows with impact speed, with a floor of half. Example: Power
                             ' 10 at XSpeed 6, YSpeed 0 gives 6/4 = 1.5 and 10 * 0.25 * 1.5 = 3.75,
