@@ -534,7 +534,7 @@ Public Class GentrieveGame
             ' Rocks are generated on every respawn, including in the starting room and boss rooms.
             ' Their power comes from the first enemy template, divided by 4 in boss-reward rooms
             ' and by 2.5 elsewhere.
-            For loopat As Integer = 1 To newRoom.EnemyMaxCount
+            For loopat As Integer = 1 To rockCount
                 Dim rock As GTActor
                 If newRoom.BossItemReward <> ITEM_TYPE.NONE Then
                     rock = GTActor.GenerateRock(forSector, newRoom.EnemiesUsed(0).Power / 4)
