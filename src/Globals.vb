@@ -294,6 +294,7 @@ Module Globals
         newImage.Save(ms, System.Drawing.Imaging.ImageFormat.Png)
         ms.Position = 0
         Texture1 = Texture2D.FromFile(GraphicsDevice, ms)
+        g2.Dispose() : newImage.Dispose() : gr.Dispose() : NewFont.Dispose()
     End Sub
 
 #End Region
@@ -387,6 +388,7 @@ Module Globals
 
             presentParams.BackBufferHeight = CANVAS_TARGET_HEIGHT
             presentParams.BackBufferWidth = CANVAS_TARGET_WIDTH
+            If GraphicsDevice IsNot Nothing Then GraphicSprites.Dispose() : GraphicsDevice.Dispose()
             GraphicsDevice = New GraphicsDevice(XNAGraphicsAdapater, DeviceType.Hardware, GentrieveGame.GameCanvas.Handle, presentParams)
             GraphicSprites = New SpriteBatch(GraphicsDevice)
 
@@ -410,10 +412,13 @@ Module Globals
                     For i As Integer = 0 To gif.frameCount - 1
                         Dim img As Image = gif.GetFrame(i)
                         StoredFrames.Add(Globals.ConvertImageToTexture2D(img, i))
+                        img.Dispose()
                     Next
+                    gif.gifImage.Dispose()
                 Case ".png"
                     Dim img As Image = Image.FromFile(imagefile)
                     StoredFrames.Add(Globals.ConvertImageToTexture2D(img))
+                    img.Dispose()
                 Case Else
                     Exit Sub
             End Select

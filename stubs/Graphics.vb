@@ -134,6 +134,11 @@ Namespace Microsoft.Xna.Framework.Graphics
             If waitMs > 0 Then Threading.Thread.Sleep(CInt(Math.Floor(waitMs)))
             _frameClock.Restart()
         End Sub
+
+        Public Sub Dispose()
+            Canvas.Dispose()
+            _backBuffer.Dispose()
+        End Sub
     End Class
 
     Public Class SpriteFont
@@ -200,6 +205,10 @@ Namespace Microsoft.Xna.Framework.Graphics
         End Sub
 
         Public Sub [End]()
+        End Sub
+
+        ''' <summary>The stand-in's batch draws straight onto the device and holds nothing to release.</summary>
+        Public Sub Dispose()
         End Sub
 
         Public Sub Draw(texture As Texture2D, destination As Rectangle, tint As Color)
