@@ -227,10 +227,7 @@ Module Globals
     End Sub
 
     Public Function GetAngle(ByVal X1 As Double, ByVal Y1 As Double, ByVal X2 As Double, ByVal Y2 As Double) As Double
-        Dim Ang As Double
-
-        Ang = 180 + Math.Atan2(Y1 - Y2, X1 - X2) * 180 / Math.PI
-        Return Ang
+        Return 180 + Math.Atan2(Y1 - Y2, X1 - X2) * 180 / Math.PI
     End Function
 
     Public Function AngleDiff(ByVal ang1 As Double, ByVal ang2 As Double, Optional ignoreSign As Boolean = True) As Double
