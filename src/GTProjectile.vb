@@ -15,10 +15,9 @@ Public Class GTProjectile
         dummyAbility.ProvidesWeapon = explosionType
 
         For k As Integer = 0 To Count - 1
-            Dim tempNothing As GTActor = Nothing
             ' Ownerless shots must pass playSound False, because the sound calls in Fire read
             ' own.X.
-            Dim tempProj As GTProjectile = Fire(tempNothing, dummyAbility, XX + Rand.Next(-1000, 1000), YY + Rand.Next(-1000, 1000), Damage, XX + Rand.Next(-scatterX, scatterX), YY + Rand.Next(-scatterY, scatterY), trgt, False, False)
+            Fire(Nothing, dummyAbility, XX + Rand.Next(-1000, 1000), YY + Rand.Next(-1000, 1000), Damage, XX + Rand.Next(-scatterX, scatterX), YY + Rand.Next(-scatterY, scatterY), trgt, False, False)
         Next
     End Sub
     ''' <summary>
@@ -100,11 +99,11 @@ Public Class GTProjectile
             Case WEAPON_TYPE.MUTLI_SUB_SHOT
                 projToFire = New GTProjectile(SPRITE_TYPE.PRIMITIVE_CIRCLE)
                 ' Size grows 8 per multiplier step: 15 at 1, 23 at 2.
-                projToFire.Sprite.UpdateSize(15 + ((damageMultiplier - 1) * 8), 15 + ((damageMultiplier - 1) * 8))
+                projToFire.Sprite.UpdateSize(SHOT_SIZE + ((damageMultiplier - 1) * CHARGE_SIZE), SHOT_SIZE + ((damageMultiplier - 1) * CHARGE_SIZE))
                 Speed = 11.25 / 1.5
                 projToFire.IgnoreMaxSpeed = True
                 ' About 0.64 per sub-shot at multiplier 1.
-                projToFire.Damage = damageMultiplier * (11.25 / 17.5)
+                projToFire.Damage = damageMultiplier * MULTI_SHOT_DMG
                 projToFire.Movement = MOVEMENT_TYPE.FLYING
             Case WEAPON_TYPE.MULTI_SHOT
                 ' The sub-shot case sets no cooldown. That lets all three (or fourteen) sub-shots
@@ -132,14 +131,14 @@ Public Class GTProjectile
 
                 If playSound Then
                     ' The last argument shrinks with the multiplier: 0.5 at 1, 0.25 at 2.
-                    Globals.PlaySound("multishot", own.X, own.Y, 0.95, 0.5 / damageMultiplier)
+                    Globals.PlaySound("multishot", own.X, own.Y, SOUND_VOLUME, 0.5 / damageMultiplier)
                 End If
 
                 Return Nothing
             Case WEAPON_TYPE.GRAPPLINGHOOK
                 projToFire = New GTProjectile(SPRITE_TYPE.PRIMITIVE_LINE)
                 projToFire.Damage = 0
-                projToFire.LifeTime = 30
+                projToFire.LifeTime = HOOK_LIFETIME
                 projToFire.Movement = MOVEMENT_TYPE.FLYING
                 Speed = 9
                 projToFire.IgnoreMaxSpeed = True
@@ -154,7 +153,7 @@ Public Class GTProjectile
                 End If
 
                 If playSound Then
-                    Globals.PlaySound("hookshot", own.X, own.Y, 0.95, 0.5)
+                    Globals.PlaySound("hookshot", own.X, own.Y, SOUND_VOLUME, 0.5)
                 End If
             Case WEAPON_TYPE.SMOKE
                 projToFire = New GTProjectile(SPRITE_TYPE.PRIMITIVE_CIRCLE)
@@ -189,7 +188,7 @@ Public Class GTProjectile
             Case WEAPON_TYPE.METAL_SHRAPNEL
                 projToFire = New GTProjectile(SPRITE_TYPE.PRIMITIVE_CIRCLE)
                 projToFire.Sprite.UpdateSize(11, 11)
-                Speed = 12 / 2
+                Speed = MAX_SPEED
                 projToFire.Damage = 0
                 projToFire.LifeTime = Rand.Next(60, 120)
                 projToFire.Movement = MOVEMENT_TYPE.BOUNCING
@@ -200,12 +199,12 @@ Public Class GTProjectile
                 projToFire = New GTProjectile(SPRITE_TYPE.PRIMITIVE_CIRCLE)
                 ' Size is 15 per multiplier with a floor of 14. For example, 1.5 gives 22.5 and
                 ' 0.9 gives 14.
-                Dim SizeShrapnel As Double = 15 * damageMultiplier
-                If SizeShrapnel < 14 Then
-                    SizeShrapnel = 14
+                Dim SizeShrapnel As Double = SHOT_SIZE * damageMultiplier
+                If SizeShrapnel < SHRAPNEL_MIN_SIZE Then
+                    SizeShrapnel = SHRAPNEL_MIN_SIZE
                 End If
                 projToFire.Sprite.UpdateSize(SizeShrapnel, SizeShrapnel)
-                Speed = 12 / 2
+                Speed = MAX_SPEED
                 projToFire.Damage = damageMultiplier
                 ' 2 / 1.6 = 1.25.
                 projToFire.BounceAmount = 2 / 1.6
@@ -216,12 +215,12 @@ Public Class GTProjectile
                 End If
             Case WEAPON_TYPE.BOMB_SHRAPNEL
                 projToFire = New GTProjectile(SPRITE_TYPE.PRIMITIVE_CIRCLE)
-                Dim SizeShrapnel As Double = 15 * damageMultiplier
-                If SizeShrapnel < 14 Then
-                    SizeShrapnel = 14
+                Dim SizeShrapnel As Double = SHOT_SIZE * damageMultiplier
+                If SizeShrapnel < SHRAPNEL_MIN_SIZE Then
+                    SizeShrapnel = SHRAPNEL_MIN_SIZE
                 End If
                 projToFire.Sprite.UpdateSize(SizeShrapnel, SizeShrapnel)
-                Speed = 12 / 2
+                Speed = MAX_SPEED
                 projToFire.Damage = damageMultiplier
                 projToFire.BounceAmount = 2 / 1.6
                 projToFire.LifeTime = 30 * 1.5
@@ -231,12 +230,12 @@ Public Class GTProjectile
                 End If
             Case WEAPON_TYPE.SUPER_BOMB_SHRAPNEL
                 projToFire = New GTProjectile(SPRITE_TYPE.PRIMITIVE_CIRCLE)
-                Dim SizeShrapnel As Double = 15 * damageMultiplier
-                If SizeShrapnel < 14 Then
-                    SizeShrapnel = 14
+                Dim SizeShrapnel As Double = SHOT_SIZE * damageMultiplier
+                If SizeShrapnel < SHRAPNEL_MIN_SIZE Then
+                    SizeShrapnel = SHRAPNEL_MIN_SIZE
                 End If
                 projToFire.Sprite.UpdateSize(SizeShrapnel, SizeShrapnel)
-                Speed = 12 / 2
+                Speed = MAX_SPEED
                 projToFire.Damage = damageMultiplier
                 projToFire.BounceAmount = 2 / 1.6
                 projToFire.LifeTime = 30 * 1.5
@@ -246,24 +245,24 @@ Public Class GTProjectile
                 End If
             Case WEAPON_TYPE.NORMAL_SHOT
                 projToFire = New GTProjectile(SPRITE_TYPE.PRIMITIVE_CIRCLE)
-                projToFire.Sprite.UpdateSize(15 + ((damageMultiplier - 1) * 8), 15 + ((damageMultiplier - 1) * 8))
+                projToFire.Sprite.UpdateSize(SHOT_SIZE + ((damageMultiplier - 1) * CHARGE_SIZE), SHOT_SIZE + ((damageMultiplier - 1) * CHARGE_SIZE))
                 Speed = 11.25 / 1.5
                 projToFire.IgnoreMaxSpeed = True
                 ' Damage per multiplier: normal 1.125, ice 1, fire 1.5, electric 0.85.
-                projToFire.Damage = damageMultiplier * (11.25 / 10)
+                projToFire.Damage = damageMultiplier * POWER_SHOT_DMG
                 projToFire.Movement = MOVEMENT_TYPE.FLYING
                 If own IsNot Nothing Then
                     own.ShotCooldown = 15
                 End If
                 If playSound Then
-                    Globals.PlaySound("normalshot", own.X, own.Y, 0.95, 0.5 / damageMultiplier)
+                    Globals.PlaySound("normalshot", own.X, own.Y, SOUND_VOLUME, 0.5 / damageMultiplier)
                 End If
             Case WEAPON_TYPE.ICE_SHOT
                 projToFire = New GTProjectile(SPRITE_TYPE.PRIMITIVE_CIRCLE)
-                projToFire.Sprite.UpdateSize(15 + ((damageMultiplier - 1) * 8), 15 + ((damageMultiplier - 1) * 8))
+                projToFire.Sprite.UpdateSize(SHOT_SIZE + ((damageMultiplier - 1) * CHARGE_SIZE), SHOT_SIZE + ((damageMultiplier - 1) * CHARGE_SIZE))
                 Speed = 11.25 / 1.5
                 projToFire.IgnoreMaxSpeed = True
-                projToFire.Damage = damageMultiplier * (11.25 / 11.25)
+                projToFire.Damage = damageMultiplier * COLD_SHOT_DMG
                 projToFire.Movement = MOVEMENT_TYPE.FLYING
                 If own IsNot Nothing Then
                     own.ShotCooldown = 14
@@ -273,24 +272,24 @@ Public Class GTProjectile
                 End If
             Case WEAPON_TYPE.FIRE_SHOT
                 projToFire = New GTProjectile(SPRITE_TYPE.PRIMITIVE_CIRCLE)
-                projToFire.Sprite.UpdateSize(15 + ((damageMultiplier - 1) * 8), 15 + ((damageMultiplier - 1) * 8))
+                projToFire.Sprite.UpdateSize(SHOT_SIZE + ((damageMultiplier - 1) * CHARGE_SIZE), SHOT_SIZE + ((damageMultiplier - 1) * CHARGE_SIZE))
                 Speed = 11.25 / 1.5
                 projToFire.IgnoreMaxSpeed = True
                 projToFire.LifeTime = 50
-                projToFire.Damage = damageMultiplier * (11.25 / 7.5)
+                projToFire.Damage = damageMultiplier * FIRE_SHOT_DMG
                 projToFire.Movement = MOVEMENT_TYPE.FLYING
                 If own IsNot Nothing Then
                     own.ShotCooldown = 15
                 End If
                 If playSound Then
-                    Globals.PlaySound("fireshot", own.X, own.Y, 0.95, 0.5 / damageMultiplier)
+                    Globals.PlaySound("fireshot", own.X, own.Y, SOUND_VOLUME, 0.5 / damageMultiplier)
                 End If
             Case WEAPON_TYPE.ELECTRIC_SHOT
                 projToFire = New GTProjectile(SPRITE_TYPE.PRIMITIVE_CIRCLE)
-                projToFire.Sprite.UpdateSize(15 + ((damageMultiplier - 1) * 8), 15 + ((damageMultiplier - 1) * 8))
+                projToFire.Sprite.UpdateSize(SHOT_SIZE + ((damageMultiplier - 1) * CHARGE_SIZE), SHOT_SIZE + ((damageMultiplier - 1) * CHARGE_SIZE))
                 Speed = 11.25 / 1.5
                 projToFire.IgnoreMaxSpeed = True
-                projToFire.Damage = damageMultiplier * 0.85
+                projToFire.Damage = damageMultiplier * ELECTRIC_SHOT_DMG
 
                 If Bouncy Then
                     projToFire.Movement = MOVEMENT_TYPE.BOUNCING
@@ -302,36 +301,36 @@ Public Class GTProjectile
                 End If
 
                 If playSound Then
-                    Globals.PlaySound("electricshot", own.X, own.Y, 0.95, 0.5 / (damageMultiplier))
+                    Globals.PlaySound("electricshot", own.X, own.Y, SOUND_VOLUME, 0.5 / (damageMultiplier))
                 End If
             Case WEAPON_TYPE.MISSILE
 
                 projToFire = New GTProjectile(SPRITE_TYPE.FULL, "missile")
-                projToFire.Sprite.UpdateSize(17, 17)
-                Speed = 12 / 2
+                projToFire.Sprite.UpdateSize(MISSILE_SIZE, MISSILE_SIZE)
+                Speed = MAX_SPEED
                 projToFire.Damage = 5 * damageMultiplier
                 projToFire.Movement = MOVEMENT_TYPE.FLYING
                 If own IsNot Nothing Then
                     own.ShotCooldown = 40
                 End If
                 If playSound Then
-                    Globals.PlaySound("missileshot", own.X, own.Y, 0.95, 0.5)
+                    Globals.PlaySound("missileshot", own.X, own.Y, SOUND_VOLUME, 0.5)
                 End If
             Case WEAPON_TYPE.SUPERMISSILE
                 projToFire = New GTProjectile(SPRITE_TYPE.FULL, "missile")
                 projToFire.Sprite.UpdateSize(21, 21)
-                Speed = 12 / 2
+                Speed = MAX_SPEED
                 projToFire.Damage = 12.5 * damageMultiplier
                 projToFire.Movement = MOVEMENT_TYPE.FLYING
                 If own IsNot Nothing Then
                     own.ShotCooldown = 75
                 End If
                 If playSound Then
-                    Globals.PlaySound("supermissileshot", own.X, own.Y, 0.95, 0.5)
+                    Globals.PlaySound("supermissileshot", own.X, own.Y, SOUND_VOLUME, 0.5)
                 End If
             Case WEAPON_TYPE.BOMB
                 projToFire = New GTProjectile(SPRITE_TYPE.FULL, "bomb")
-                projToFire.Sprite.UpdateSize(15, 15)
+                projToFire.Sprite.UpdateSize(BOMB_SIZE, BOMB_SIZE)
                 ' Bombs do not move. They explode when destroyed, which by default happens after
                 ' the 150 lifetime.
                 Speed = 0
@@ -341,7 +340,7 @@ Public Class GTProjectile
                     own.ShotCooldown = 30
                 End If
                 If playSound Then
-                    Globals.PlaySound("placebomb", own.X, own.Y, 0.95, 0.5)
+                    Globals.PlaySound("placebomb", own.X, own.Y, SOUND_VOLUME, 0.5)
                 End If
 
             Case WEAPON_TYPE.SUPERBOMB
@@ -355,13 +354,13 @@ Public Class GTProjectile
                     own.ShotCooldown = 3 * 35
                 End If
                 If playSound Then
-                    Globals.PlaySound("placebomb", own.X, own.Y, 0.95, 0.5)
+                    Globals.PlaySound("placebomb", own.X, own.Y, SOUND_VOLUME, 0.5)
                 End If
             Case WEAPON_TYPE.GRENADE
                 projToFire = New GTProjectile(SPRITE_TYPE.FULL, "grenade")
-                projToFire.Sprite.UpdateSize(17, 17)
+                projToFire.Sprite.UpdateSize(GRENADE_SIZE, GRENADE_SIZE)
                 projToFire.Name = "Grenade"
-                Speed = 12 / 2
+                Speed = MAX_SPEED
                 projToFire.Damage = 7.5 * damageMultiplier
                 projToFire.Movement = MOVEMENT_TYPE.BOUNCING
                 If own IsNot Nothing Then
@@ -369,13 +368,13 @@ Public Class GTProjectile
                 End If
 
                 If playSound Then
-                    Globals.PlaySound("throw", own.X, own.Y, 0.95, 0.5)
+                    Globals.PlaySound("throw", own.X, own.Y, SOUND_VOLUME, 0.5)
                 End If
             Case WEAPON_TYPE.SUPERGRENADE
                 projToFire = New GTProjectile(SPRITE_TYPE.FULL, "grenade")
                 projToFire.Sprite.UpdateSize(21, 21)
                 projToFire.Name = "SuperGrenade"
-                Speed = 12 / 2
+                Speed = MAX_SPEED
                 projToFire.Damage = 15 * damageMultiplier
                 projToFire.Movement = MOVEMENT_TYPE.BOUNCING
                 If own IsNot Nothing Then
@@ -383,7 +382,7 @@ Public Class GTProjectile
                 End If
 
                 If playSound Then
-                    Globals.PlaySound("throw", own.X, own.Y, 0.95, 0.5)
+                    Globals.PlaySound("throw", own.X, own.Y, SOUND_VOLUME, 0.5)
                 End If
         End Select
 
@@ -395,7 +394,7 @@ Public Class GTProjectile
 
         ' A LifeTime of 0 means no case set one, so the default is 150 updates.
         If projToFire.LifeTime = 0 Then
-            projToFire.LifeTime = 150
+            projToFire.LifeTime = DEFAULT_SHOTTIME
         End If
 
         projToFire.IgnoreFriction = True
@@ -517,7 +516,7 @@ Public Class GTProjectile
         ' each update. The hook lets go once the tile is no longer SOLID.
         If GrappleOwner IsNot Nothing Then
             Dim ang As Double = GetAngle(Owner.X, Owner.Y, X, Y)
-            Owner.Move(moveToValueX(ang) * 6 * 0.75, moveToValueY(ang) * 6 * 0.75, False)
+            Owner.Move(moveToValueX(ang) * MAX_SPEED * 0.75, moveToValueY(ang) * MAX_SPEED * 0.75, False)
             If GrappleOwner.Type <> TILE_TYPE.SOLID Then
                 DestroyProjectile()
             End If
@@ -537,7 +536,7 @@ Public Class GTProjectile
                     ' update.
                     If Type = WEAPON_TYPE.GRAPPLINGHOOK And Owner IsNot Nothing And Not tile.Flags = TILE_FLAG.DAMAGING Then
                         GrappleOwner = tile
-                        PlaySound("hookhit", X, Y, 0.95, 0.5)
+                        PlaySound("hookhit", X, Y, SOUND_VOLUME, 0.5)
                         XSpeed = 0
                         YSpeed = 0
                         Return
