@@ -210,21 +210,21 @@ Public Class GTActor
         Dim sprType As String
         Dim moveType As MOVEMENT_TYPE
         'Choose the enemy to create based on the power level
-        If pwr <= 7 Then
+        If pwr <= SMALL_ENEMY_THRESHOLD Then
             'Tier 1 Bot Carriers
             Select Case Rand.Next(0, 3)
                 Case 0 : sprType = "littlebot" : moveType = MOVEMENT_TYPE.NORMAL_WALK
                 Case 1 : sprType = "securitybot" : moveType = MOVEMENT_TYPE.FLYING
                 Case 2 : sprType = "fixedbot" : moveType = MOVEMENT_TYPE.FIXED
             End Select
-        ElseIf pwr > 7 And pwr <= 15 Then
+        ElseIf pwr > SMALL_ENEMY_THRESHOLD And pwr <= MEDIUM_ENEMY_THRESHOLD Then
             'Tier 2 Bot Carriers
             Select Case Rand.Next(0, 3)
                 Case 0 : sprType = "twoleg" : moveType = MOVEMENT_TYPE.NORMAL_WALK
                 Case 1 : sprType = "midship" : moveType = MOVEMENT_TYPE.FLYING
                 Case 2 : sprType = "fixedbot" : moveType = MOVEMENT_TYPE.FIXED
             End Select
-        ElseIf pwr > 15 And pwr <= 25 Then
+        ElseIf pwr > MEDIUM_ENEMY_THRESHOLD And pwr <= LARGE_ENEMY_THRESHOLD Then
             'Tier 3 Bot Carriers
             Select Case Rand.Next(0, 3)
                 Case 0 : sprType = "ballbot" : moveType = MOVEMENT_TYPE.NORMAL_WALK
@@ -255,34 +255,34 @@ Public Class GTActor
         'Update the size
         Dim newsize As Integer = res.Power
         'Create the abilities to give to the actor
-        If Rand.Next(0, 2) = 0 Or res.Power > 15 Or res.Movement = MOVEMENT_TYPE.FIXED Then
+        If Rand.Next(0, 2) = 0 Or res.Power > MEDIUM_ENEMY_THRESHOLD Or res.Movement = MOVEMENT_TYPE.FIXED Then
             'Crate a randomly powerful weapon for this robot
-            If res.Power <= 7 Then
+            If res.Power <= SMALL_ENEMY_THRESHOLD Then
                 'All 7 and below robots can have small weapons
                 res.GiveWeapon(WEAPON_POWER.SMALL, skipGrenade)
-            ElseIf res.Power > 7 And res.Power <= 15 Then
+            ElseIf res.Power > SMALL_ENEMY_THRESHOLD And res.Power <= MEDIUM_ENEMY_THRESHOLD Then
                 'Robots of 8-15 can have small or medium weapons and/or passive abilities
                 Select Case Rand.Next(0, 2)
                     Case 0 : res.GiveWeapon(WEAPON_POWER.SMALL, skipGrenade) : res.GivePassive()
                     Case 1 : res.GiveWeapon(WEAPON_POWER.MEDIUM, skipGrenade)
                 End Select
                 'The new size due to the passive abilities given increases
-                newsize = res.Power - 7 + 2
-            ElseIf res.Power > 15 And res.Power <= 25 Then
+                newsize = res.Power - SMALL_ENEMY_THRESHOLD + 2
+            ElseIf res.Power > MEDIUM_ENEMY_THRESHOLD And res.Power <= LARGE_ENEMY_THRESHOLD Then
                 'Robots of 16-25 can have medium or large weapons and/or passive abilities
                 Select Case Rand.Next(0, 2)
                     Case 0 : res.GiveWeapon(WEAPON_POWER.MEDIUM, skipGrenade) : res.GivePassive(True)
                     Case 1 : res.GiveWeapon(WEAPON_POWER.LARGE, skipGrenade)
                 End Select
                 'The new size due to the passive abilities given increases
-                newsize = res.Power - 15 + 4
+                newsize = res.Power - MEDIUM_ENEMY_THRESHOLD + 4
             Else
                 'Robots of 26+ get small and large weapons and passive abilities
                 res.GiveWeapon(WEAPON_POWER.SMALL, skipGrenade)
                 res.GiveWeapon(WEAPON_POWER.LARGE, skipGrenade)
                 res.GivePassive()
                 'The new size due to the passive abilities given increases
-                newsize = res.Power - 25 + 6
+                newsize = res.Power - LARGE_ENEMY_THRESHOLD + 6
             End If
             'Add a bit of armor to the enemy
             If res.Movement <> MOVEMENT_TYPE.FIXED Then
@@ -292,11 +292,11 @@ Public Class GTActor
                 res.Health = res.MaxHealth
             End If
         Else
-            If res.Power > 7 Then
+            If res.Power > SMALL_ENEMY_THRESHOLD Then
                 'This enemy is stronger. Give a passive ability instead to prevent shots from occuring too quickly
                 res.GivePassive(True)
                 'The new size due to the passive abilities given increases
-                newsize = res.Power - 7 + 2
+                newsize = res.Power - SMALL_ENEMY_THRESHOLD + 2
             End If
         End If
 
@@ -304,9 +304,9 @@ Public Class GTActor
         newsize = newsize * 4 + 30
         ' Size examples: unarmed power 5 gives 50; armed power 20 gives (20 - 15 + 4) × 4 + 30 =
         ' 66; armed power 42 gives 122, capped to 98.
-        If newsize > 98 Then newsize = 98
+        If newsize > MAX_AI_SIZE Then newsize = MAX_AI_SIZE
         'Fixed robots don't grow with power
-        If res.Movement = MOVEMENT_TYPE.FIXED Then newsize = 50
+        If res.Movement = MOVEMENT_TYPE.FIXED Then newsize = TILE_SIZE
         res.Sprite.UpdateSize(newsize, newsize)
         'Set the tint color
         If res.Abilities.Count > 0 Then
@@ -334,7 +334,7 @@ Public Class GTActor
         'The ID of "BIG_" has pre-determined common and uncommon items
         If item.ToString.Contains("BIG_") Then
             'Play the sound effect
-            PlaySound("bigitem", Me.X, Me.Y, 0.95, 0.5)
+            PlaySound("bigitem", Me.X, Me.Y, SOUND_VOLUME, 0.5)
             ' This branch is chosen by the enum member's name containing "BIG_", so renaming
             ' ITEM_TYPE members changes how they are picked up. All other members are treated as
             ' heals or ammo.
@@ -380,8 +380,8 @@ Public Class GTActor
                     ' the start gives 3900.
                     GentrieveGame.EndGame = True
                     'Give yourself 13 seconds per room to escape
-                    GentrieveGame.EndGameTimer = GentrieveGame.LoadedSector.CurrentRoom.RoomsFromStart * 780
-                    PlayMusic(Rand.Next(0, 1), True)
+                    GentrieveGame.EndGameTimer = GentrieveGame.LoadedSector.CurrentRoom.RoomsFromStart * ENDGAME_TIME_PER_ROOM
+                    PlayMusic(Rand.Next(0, ACTION_SONG_COUNT), True)
                 Case Else : Me.AddAbility(item)
             End Select
             Me.ItemsCollected += 1
@@ -389,14 +389,14 @@ Public Class GTActor
             'The other items are only added ammo
             'If this is health, give a special sound effect
             If item = ITEM_TYPE.SMALL_HEALTH Then
-                PlaySound("smallitem", Me.X, Me.Y, 0.95, 0.5)
+                PlaySound("smallitem", Me.X, Me.Y, SOUND_VOLUME, 0.5)
                 ' Small health heals 10 and super health 20, both capped at MaxHealth by Heal.
-                Me.Heal(10)
+                Me.Heal(SMALL_HEALTH_HEAL)
             ElseIf item = ITEM_TYPE.SMALL_SUPER_HEALTH Then
-                PlaySound("smallitem", Me.X, Me.Y, 0.95, 0.5)
-                Me.Heal(20)
+                PlaySound("smallitem", Me.X, Me.Y, SOUND_VOLUME, 0.5)
+                Me.Heal(SUPER_HEALTH_HEAL)
             Else
-                PlaySound("smallitem", Me.X, Me.Y, 0.95, 0.5)
+                PlaySound("smallitem", Me.X, Me.Y, SOUND_VOLUME, 0.5)
                 Me.AddAmmo(item)
             End If
         End If
@@ -435,7 +435,7 @@ Public Class GTActor
         End If
         If Abil.Type = ITEM_TYPE.BIG_SHIELDS Then
             ' Each shield pickup refills the shield to 9.25, the cap Update enforces.
-            Me.ShieldHealth = 9.25
+            Me.ShieldHealth = MAX_SHIELDS
         End If
 
         'Update the information panel
@@ -510,11 +510,11 @@ Public Class GTActor
             If Me Is GentrieveGame.PlayerActor Then
                 ' From empty, the player regenerates to the 9.25 cap in about 617 updates and an
                 ' enemy in about 1850.
-                Me.ShieldHealth += 0.015
+                Me.ShieldHealth += SHIELD_CHARGE_RATE
             Else
                 Me.ShieldHealth += 0.005
             End If
-            If Me.ShieldHealth > 9.25 Then Me.ShieldHealth = 9.25
+            If Me.ShieldHealth > MAX_SHIELDS Then Me.ShieldHealth = MAX_SHIELDS
             'If the object is the player, update the shield indicator
             If Me Is GentrieveGame.PlayerActor Then
                 GentrieveGame.UpdateShields(Me)
@@ -538,7 +538,7 @@ Public Class GTActor
     'Returns whether or not the enemy can see the object given by the ID
     Public Function CanSee(ByRef target As GTActor) As Boolean
         'This is a funciton so it can be altered in case line of sight probelms occur!
-        Return GentrieveGame.LoadedSector.LineOfSight(Me.X, Me.Y, target.X, target.Y, 850, False) <> TILE_TYPE.SOLID
+        Return GentrieveGame.LoadedSector.LineOfSight(Me.X, Me.Y, target.X, target.Y, DEFAULT_LOS_DISTANCE, False) <> TILE_TYPE.SOLID
     End Function
 
     'Returns whether or not this weapon can be fired due to no ammo/picked up
@@ -612,16 +612,16 @@ Public Class GTActor
             'If not shooting, charge the shot. Else, shoot the charged shot at the place provided
             If Not shoot Then
                 'The maximum shot power is 4.
-                If Me.ChargedShot < 4 Then
+                If Me.ChargedShot < MAX_CHARGE_SHOT Then
                     ' ChargedShot runs from 1, the uncharged value ResetChargedShot sets, up to 4,
                     ' rising by 0.03 × chargeMultiplier per call. At multiplier 1 it takes 39
                     ' calls to reach 2.15 and 100 calls to reach 4.
-                    Me.ChargedShot += 0.03 * chargeMultiplier
+                    Me.ChargedShot += CHARGE_RATE * chargeMultiplier
                     'Bound the charge shot
-                    If Me.ChargedShot > 4 Then Me.ChargedShot = 4
+                    If Me.ChargedShot > MAX_CHARGE_SHOT Then Me.ChargedShot = MAX_CHARGE_SHOT
                 End If
                 'Make the charge shot visible (and unpassable by projectiles) if it reaches a certain size (2.15+)
-                If Me.ChargedShot >= 2.15 Then
+                If Me.ChargedShot >= CHARGE_THRESHOLD Then
                     ' 2.15 is the same threshold used for firing below and in processAI; under it
                     ' the charge is neither shown nor fireable. The sprite diameter is 15 +
                     ' (charge - 1) × 8, which is 24.2 at 2.15 and 39 at full charge.
@@ -629,7 +629,7 @@ Public Class GTActor
                     Me._chargeSprite.X = GTProjectile.GetFirePositionX(Me, targetX, targetY)
                     Me._chargeSprite.Y = GTProjectile.GetFirePositionY(Me, targetX, targetY)
                     'The size grows with the charge of the shot
-                    Me._chargeSprite.Sprite.UpdateSize(15 + ((Me.ChargedShot - 1) * 4) * 2, 15 + ((Me.ChargedShot - 1) * 4) * 2)
+                    Me._chargeSprite.Sprite.UpdateSize(SHOT_SIZE + ((Me.ChargedShot - 1) * 4) * 2, SHOT_SIZE + ((Me.ChargedShot - 1) * 4) * 2)
                     'Tint the charge to the weapon's color
                     Me._chargeSprite.Sprite.Tint = GTSprite.GetWeaponTintColor(abil.ProvidesWeapon)
                     'Bound the fade to begin at full brightness
@@ -637,17 +637,17 @@ Public Class GTActor
                     'Play the sound forming up
                     If Me.ChargedShotSound Is Nothing Then
                         Me.ChargedShotSound = GTEffects.GetCue("chargeshot")
-                        PlayCuedSound(Me.ChargedShotSound, Me.X, Me.Y, 0.95, 0.1)
+                        PlayCuedSound(Me.ChargedShotSound, Me.X, Me.Y, SOUND_VOLUME, 0.1)
                     Else
                         ' The last argument rises with the charge, from about 0.58 at 2.15 to 1.0
                         ' at 4. The cue is created once and reused until the shot is fired or
                         ' reset.
-                        PlayCuedSound(Me.ChargedShotSound, Me.X, Me.Y, 0.95, 0.1 + (0.9 * (Me.ChargedShot / 4)))
+                        PlayCuedSound(Me.ChargedShotSound, Me.X, Me.Y, SOUND_VOLUME, 0.1 + (0.9 * (Me.ChargedShot / MAX_CHARGE_SHOT)))
                     End If
                 End If
             Else
                 'Make sure the shot is at least begun to be formed. Otherwise don't do anything
-                If Me.ChargedShot >= 2.15 Then
+                If Me.ChargedShot >= CHARGE_THRESHOLD Then
                     'Turn off the charged shot
                     Me._chargeSprite.Sprite.Visible = False
                     ' Releasing below 2.15 fires nothing, but the charge is still set back to 1
@@ -708,13 +708,13 @@ Public Class GTActor
                 Next
                 'Play the testification that ammo has been filled up
                 If somethingWasDone Then
-                    PlaySound("portalvisit", Me.X, Me.Y, 0.95, 0.5)
+                    PlaySound("portalvisit", Me.X, Me.Y, SOUND_VOLUME, 0.5)
                     GentrieveGame.UpdateAmmo(GentrieveGame.PlayerActor)
                     GentrieveGame.UpdateHealth(GentrieveGame.PlayerActor)
                 End If
                 'Win the game if the game has met the winning conditions
                 If GentrieveGame.EndGame Then
-                    PlaySound("portalvisit", Me.X, Me.Y, 0.95, 0.5)
+                    PlaySound("portalvisit", Me.X, Me.Y, SOUND_VOLUME, 0.5)
                     'Reset the game - Player Wins!
                     GentrieveGame.WinGame()
                 End If
@@ -777,7 +777,7 @@ Public Class GTActor
                 Dim canChargeShot As Boolean = (abil.ProvidesWeapon = WEAPON_TYPE.ELECTRIC_SHOT Or abil.ProvidesWeapon = WEAPON_TYPE.FIRE_SHOT Or _
                     abil.ProvidesWeapon = WEAPON_TYPE.ICE_SHOT Or abil.ProvidesWeapon = WEAPON_TYPE.NORMAL_SHOT)
                 'First, find out the base odds of firing the weapon in the first place... Then, increase them or decrease them by weapon type
-                Dim chanceToFire As Integer = 60
+                Dim chanceToFire As Integer = AI_FIRE_RATE
                 If abil.ProvidesWeapon = WEAPON_TYPE.MISSILE Or abil.ProvidesWeapon = WEAPON_TYPE.GRENADE Then
                     ' chanceToFire is an Integer, so 60 × 2.25 stores 135 and 60 × 3.5 stores 210.
                     ' Each weapon rolls 1 in that number per update, so an actor with several
@@ -790,7 +790,7 @@ Public Class GTActor
                 If GentrieveGame.PlayerActor.Health > 0 And Rand.Next(0, chanceToFire) = 0 AndAlso CanSee(GentrieveGame.PlayerActor) Then
                     ' Getting here needs a living player, a won roll and line of sight. Because of
                     ' AndAlso, CanSee runs only after the roll succeeds.
-                    If Me.ChargedShot >= 2.15 And canChargeShot Then
+                    If Me.ChargedShot >= CHARGE_THRESHOLD And canChargeShot Then
                         Me.ChargeShot(abil, True, GentrieveGame.PlayerActor.X, GentrieveGame.PlayerActor.Y)
                     Else
                         GTProjectile.Fire(Me, abil, GentrieveGame.PlayerActor.X, GentrieveGame.PlayerActor.Y, 1, 0, 0, SHOT_TARGET.PLAYER, True, False)
@@ -798,7 +798,7 @@ Public Class GTActor
                 Else
                     If canChargeShot Then
                         'See if it's possible to charge the shot (if no freeze timer!)
-                        If Me.ChargedShot >= 2.15 Or GentrieveGame.PlayerActor.FrozenTimer = 0 Or abil.ProvidesWeapon <> WEAPON_TYPE.ICE_SHOT Then
+                        If Me.ChargedShot >= CHARGE_THRESHOLD Or GentrieveGame.PlayerActor.FrozenTimer = 0 Or abil.ProvidesWeapon <> WEAPON_TYPE.ICE_SHOT Then
                             ' Charging is skipped only when all three hold: the weapon is
                             ' ICE_SHOT, the player is already frozen, and the charge is under
                             ' 2.15. Every chargeable weapon adds to the one shared ChargedShot, so
@@ -861,14 +861,14 @@ Public Class GTActor
                     ' Tile columns are converted to X units as MyX × 50, taking tiles as 50 wide.
                     ' A gap counts only for a non-solid bottom tile ahead of the actor while it is
                     ' standing.
-                    If tl.Type <> TILE_TYPE.SOLID And Me.State = OBJECT_STATE.STANDING And ((Me.AI_walking_dir = WALKING_DIR.RIGHT And tl.MyX * 50 > Me.X) Or (Me.AI_walking_dir = WALKING_DIR.LEFT And tl.MyX * 50 + 50 < Me.X)) Then
+                    If tl.Type <> TILE_TYPE.SOLID And Me.State = OBJECT_STATE.STANDING And ((Me.AI_walking_dir = WALKING_DIR.RIGHT And tl.MyX * TILE_SIZE > Me.X) Or (Me.AI_walking_dir = WALKING_DIR.LEFT And tl.MyX * TILE_SIZE + TILE_SIZE < Me.X)) Then
                         jumpCheckGap = True
                         Exit For
                     End If
                 Next
 
                 'By default, don't move. Then, move if any obstacle is detected as needing to move based on the AI!
-                Me.Move(Me.AI_walking_dir * 0.275, 0, False)
+                Me.Move(Me.AI_walking_dir * DEFAULT_WALK_SPEED, 0, False)
                 'If the person has noticed a hole in the ground, turn around if the playerDist is above 150 pixels or he is next to the person
                 If jumpCheckGap And (Not isBehindOfPlayer Or canJump Or Me.GetBoundries(BOUNDRY.BOTTOM) > GentrieveGame.PlayerActor.Y) Then
                     ' Walking away from the player, being more than 300 away, or having its bottom
@@ -885,22 +885,22 @@ Public Class GTActor
                 'Otherwise, jump away if the player is in the room, if the person CAN JUMP AWAY directly/backwards, there is no obstacles directly in front ot him or 
                 '  the player isn't within 120 pixels of him.
                 '  **(Occasionally, randomly jump away when the player tries to get near to him)
-                If hasSolidSides Or Rand.Next(0, 300) = 0 Or (Me.JumpsUsed > 0 And Me.YSpeed < 0) Then
+                If hasSolidSides Or Rand.Next(0, AI_JUMP_RATE) = 0 Or (Me.JumpsUsed > 0 And Me.YSpeed < 0) Then
                     ' The 1 in 300 roll triggers a turn or jump now and then even with no wall
                     ' ahead. Under a solid ceiling JumpsUsed was just set to MaxJumpCount, so once
                     ' YSpeed is positive this reads the actor as out of jumps and turns it.
                     If Not isBehindOfPlayer Or Me.MaxJumpCount = 0 Or (Me.MaxJumpCount <= Me.JumpsUsed And Me.YSpeed > 0) Then
                         Me.AI_walking_dir *= -1 ' Turn around
                     ElseIf Me.State = OBJECT_STATE.STANDING Or Me.YSpeed >= 0 Then
-                        Me.Jump(5, True)
+                        Me.Jump(DEFAULT_JUMP, True)
                     ElseIf GentrieveGame.PlayerActor.Y < Me.Y Then
-                        Me.Jump(5, False)
+                        Me.Jump(DEFAULT_JUMP, False)
                     End If
                 End If
             Case MOVEMENT_TYPE.FLYING
                 'Fly directly at them - Move directly towards them. Basically, flies in the direction the player is in...
                 '  They aim for the ceiling or ground whenever possible
-                If (flyToX = 0 And flyToY = 0) Or Rand.Next(0, 180) = 0 Or (Me.XSpeed = 0 And Me.YSpeed = 0) Or GentrieveGame.LoadedSector.GetTile(flyToX, flyToY).Type = TILE_TYPE.LIQUID _
+                If (flyToX = 0 And flyToY = 0) Or Rand.Next(0, FIND_NEW_FLY_POS) = 0 Or (Me.XSpeed = 0 And Me.YSpeed = 0) Or GentrieveGame.LoadedSector.GetTile(flyToX, flyToY).Type = TILE_TYPE.LIQUID _
                     Or Not hasWeapon And Distance(Me.X, Me.Y, flyToX, flyToY) < 50 Then
                     ' New target when there is none yet, on a 1 in 180 roll, when stopped, when
                     ' the target tile is liquid, or when unarmed and within 50 of it. And binds
@@ -910,18 +910,18 @@ Public Class GTActor
                         ' Offsets run from -250 to 249. A spot is accepted when it has line of
                         ' sight to the player and from the actor; after 31 tries the last sample
                         ' is kept even if blocked.
-                        flyToX = Me.X + Rand.Next(-250, 250)
-                        flyToY = Me.Y + Rand.Next(-250, 250)
-                        If GentrieveGame.LoadedSector.LineOfSight(flyToX, flyToY, GentrieveGame.PlayerActor.X, GentrieveGame.PlayerActor.Y, 850, False) <> TILE_TYPE.SOLID _
-                            AndAlso GentrieveGame.LoadedSector.LineOfSight(Me.X, Me.Y, flyToX, flyToY, 850, False) <> TILE_TYPE.SOLID Then
+                        flyToX = Me.X + Rand.Next(-FLY_POS_AREA, FLY_POS_AREA)
+                        flyToY = Me.Y + Rand.Next(-FLY_POS_AREA, FLY_POS_AREA)
+                        If GentrieveGame.LoadedSector.LineOfSight(flyToX, flyToY, GentrieveGame.PlayerActor.X, GentrieveGame.PlayerActor.Y, DEFAULT_LOS_DISTANCE, False) <> TILE_TYPE.SOLID _
+                            AndAlso GentrieveGame.LoadedSector.LineOfSight(Me.X, Me.Y, flyToX, flyToY, DEFAULT_LOS_DISTANCE, False) <> TILE_TYPE.SOLID Then
                             Exit Do
                         End If
-                        shots += 1 : If shots > 30 Then Exit Do
+                        shots += 1 : If shots > FLY_POS_CHECKS Then Exit Do
                     Loop
                 End If
                 'Move toward the target direction with a slow speed
                 Dim moveToAngle As Double = GetAngle(Me.X, Me.Y, flyToX, flyToY)
-                Me.Move(moveToValueX(moveToAngle) * 0.275, moveToValueY(moveToAngle) * 0.275, False)
+                Me.Move(moveToValueX(moveToAngle) * DEFAULT_WALK_SPEED, moveToValueY(moveToAngle) * DEFAULT_WALK_SPEED, False)
                 If GentrieveGame.PlayerActor.X > Me.X Then
                     Me.Sprite.UpdateDirection(SpriteEffects.FlipHorizontally, IMAGE_SECTION.TOP)
                 Else
@@ -932,10 +932,10 @@ Public Class GTActor
         '....Don't need to worry about the rest as it can't shoot, nor do any AI...
         If Me.Movement = MOVEMENT_TYPE.BOUNCING Or Me.Movement = MOVEMENT_TYPE.FIXED Then
             'They can only drop items if they can drop items (Room's final item type isn't none) and the room can have more enemies (having <4 enemies in it), Maximum of 1 drop rate / 5 seconds
-            If GentrieveGame.LoadedSector.CurrentRoom.BossItemReward <> ITEM_TYPE.NONE AndAlso Rand.Next(0, 300) = 0 AndAlso GentrieveGame.LoadedSector.CurrentRoom.ActorsInRoom(False) < 4 Then
+            If GentrieveGame.LoadedSector.CurrentRoom.BossItemReward <> ITEM_TYPE.NONE AndAlso Rand.Next(0, BOSS_GENERATE_BADDIE) = 0 AndAlso GentrieveGame.LoadedSector.CurrentRoom.ActorsInRoom(False) < BOSS_GENERATE_BADDIE_LIMIT Then
                 'This object is allowed to be created. Now create it at the location that was given
                 'The power level is 40% the current power level of the room.
-                Dim pwr As Double = Math.Floor(GentrieveGame.LoadedSector.CurrentRoom.EnemiesUsed(0).Power * 0.4)
+                Dim pwr As Double = Math.Floor(GentrieveGame.LoadedSector.CurrentRoom.EnemiesUsed(0).Power * BOSS_GENERATE_BADDIE_RATIO)
                 ' The new actor gets 40% of the power of the room's first enemy, floored, with a
                 ' minimum of 2: power 20 gives 8 and power 4 gives 2. The minimum also keeps
                 ' GenerateActor from returning Nothing.
@@ -958,17 +958,17 @@ Public Class GTActor
         If touchedPlayer And Me.HoldingObject Is Nothing And Not GentrieveGame.PlayerActor.DashThrow Then
             ' Example: MaxHealth 15 deals 4. Touch damage also needs the player's Fade at 0, this
             ' actor neither thrown nor holding anything, and the player not dash-throwing.
-            GentrieveGame.PlayerActor.Damage(Math.Ceiling(Me.MaxHealth * 0.25), DAMAGE_EFFECT.WIGGLE)
+            GentrieveGame.PlayerActor.Damage(Math.Ceiling(Me.MaxHealth * BUMP_DAMAGE_FACTOR), DAMAGE_EFFECT.WIGGLE)
         End If
 
         ' Make sure not to go out of bounds when walking...
-        If Me.XSpeed > 2 Then Me.XSpeed = 2
-        If Me.XSpeed < -2 Then Me.XSpeed = -2
+        If Me.XSpeed > AI_MAX_SPEED Then Me.XSpeed = AI_MAX_SPEED
+        If Me.XSpeed < -AI_MAX_SPEED Then Me.XSpeed = -AI_MAX_SPEED
         ' YSpeed is clamped only for flyers, so walkers and bouncers keep their full jump and fall
         ' speeds.
         If Me.Movement = MOVEMENT_TYPE.FLYING Then
-            If Me.YSpeed > 2 Then Me.YSpeed = 2
-            If Me.YSpeed < -2 Then Me.YSpeed = -2
+            If Me.YSpeed > AI_MAX_SPEED Then Me.YSpeed = AI_MAX_SPEED
+            If Me.YSpeed < -AI_MAX_SPEED Then Me.YSpeed = -AI_MAX_SPEED
         End If
     End Sub
 
@@ -985,7 +985,7 @@ Public Class GTActor
     'Damages the GTActor in question (returns true if dead)
     Public Function Damage(ByVal amount As Double, Optional ByVal effect As DAMAGE_EFFECT = DAMAGE_EFFECT.NONE) As Boolean
         'See if this actor doesn't have an active shield..
-        If Me.ShieldHealth >= 0.25 * 11 Then
+        If Me.ShieldHealth >= SHIELD_THRESHOLD Then
             'They do! Use up that shield before anything happens!
             Dim backupAMT As Double = amount
             'Minus the current shield using up health
@@ -1003,7 +1003,7 @@ Public Class GTActor
             Me._shieldSprite.Sprite.Fade = 0
             Me._shieldSprite.X = Me.X
             Me._shieldSprite.Y = Me.Y
-            PlaySound("shieldhit", Me.X, Me.Y, 0.95, 0.5)
+            PlaySound("shieldhit", Me.X, Me.Y, SOUND_VOLUME, 0.5)
         Else
             ' Any hit that lands while the shield is below 2.75 drops it to 0, so regeneration in
             ' Update starts over. The player needs about 184 updates at 0.015 to get back to 2.75.
@@ -1015,7 +1015,7 @@ Public Class GTActor
         ' recovery window.
         Me.Health -= amount
         If Me.Health < 0 Then Me.Health = 0
-        PlaySound("damage", Me.X, Me.Y, 0.95, 0.5)
+        PlaySound("damage", Me.X, Me.Y, SOUND_VOLUME, 0.5)
         If Me Is GentrieveGame.PlayerActor Then
             GentrieveGame.UpdateHealth(Me)
         End If
@@ -1027,7 +1027,7 @@ Public Class GTActor
         If Me.Health = 0 Then
             ' Health was clamped to 0 above, so this exact test catches every lethal hit. A 60 ×
             ' 60 sprite gives an explosion value of 8 and offsets of 13.5 and 30.
-            GTProjectile.CauseExplosion(Me.X, Me.Y, (Me.Sprite.TotalSizeX + Me.Sprite.TotalSizeY) / 15, 0, WEAPON_TYPE.METAL_SHRAPNEL, Me.Sprite.TotalSizeX * 0.45 / 2, Me.Sprite.TotalSizeY / 2, SHOT_TARGET.NOBODY)
+            GTProjectile.CauseExplosion(Me.X, Me.Y, (Me.Sprite.TotalSizeX + Me.Sprite.TotalSizeY) / 15, 0, WEAPON_TYPE.METAL_SHRAPNEL, Me.Sprite.TotalSizeX * FEATHER_OBJECT_EDGES / 2, Me.Sprite.TotalSizeY / 2, SHOT_TARGET.NOBODY)
             If Not Me.Sprite.IgnoreState Then
                 'Only drop objects and drain batteries if the object actually existed...
                 GTItem.GenerateItemsFromDeadActor(Me)
@@ -1038,10 +1038,10 @@ Public Class GTActor
             ' RemoveFrom only queues this actor and its child sprites, so the rest of this method
             ' still runs against the loaded sector.
             Me.RemoveFrom(GentrieveGame.LoadedSector)
-            If Me.Power >= 15 Then
-                PlaySound("bigdeath", Me.X, Me.Y, 0.95, 0.5)
+            If Me.Power >= MEDIUM_ENEMY_THRESHOLD Then
+                PlaySound("bigdeath", Me.X, Me.Y, SOUND_VOLUME, 0.5)
             Else
-                PlaySound("smalldeath", Me.X, Me.Y, 0.95, 0.5)
+                PlaySound("smalldeath", Me.X, Me.Y, SOUND_VOLUME, 0.5)
             End If
             'If this object is the last object of the room, the drop chunks of the room number name!
             Me.DiedCount += 1
@@ -1087,12 +1087,12 @@ Public Class GTActor
                         Me.YSpeed = 0
                     End If
                     'Only have it frozen if does more than 3.75 points of damage at a time!
-                    If amount >= 0.75 * 5 And Me.Power <= 25 Then
+                    If amount >= 0.75 * 5 And Me.Power <= LARGE_ENEMY_THRESHOLD Then
                         'Make a freezing sound which is disabled as movement is disabled
-                        PlaySound("freeze", Me.X, Me.Y, 0.95, 0.5)
+                        PlaySound("freeze", Me.X, Me.Y, SOUND_VOLUME, 0.5)
                         ' Example: 5 damage gives a FrozenTimer of 300. Actors above power 25 are
                         ' slowed but never frozen.
-                        Me.FrozenTimer = amount * 60
+                        Me.FrozenTimer = amount * FRAME_RATE
                     End If
                 Case DAMAGE_EFFECT.WIGGLE
                     'Shake the player!
@@ -1100,7 +1100,7 @@ Public Class GTActor
                     Me.YSpeed += Rand.Next(-2, 8) / 4
                 Case DAMAGE_EFFECT.ZAP
                     'Move to a random place in the room
-                    If amount >= 3.15 And Me.Power <= 25 And Not Me Is GentrieveGame.PlayerActor Then
+                    If amount >= 3.15 And Me.Power <= LARGE_ENEMY_THRESHOLD And Not Me Is GentrieveGame.PlayerActor Then
                         GentrieveGame.LoadedSector.CurrentRoom.MoveObjToValidSpace(GentrieveGame.LoadedSector, Me, True, False)
                     Else
                         If Me Is GentrieveGame.PlayerActor Then
