@@ -25,7 +25,7 @@ Public Class GTObject
     <NonSerialized()> Public JumpsUsed As Integer
     <NonSerialized()> Public JumpTimer As Integer
     Public IgnoreFriction As Boolean = False
-    Public BounceAmount As Double = 0.5
+    Public BounceAmount As Double = BOUNCE_AMOUNT
     Public IgnoreMaxSpeed As Boolean
 
     'Rolling
@@ -60,7 +60,7 @@ Public Class GTObject
         If obj Is Me Then Return False      'can't pick yourself up
         ' The object must be under 90% of the holder's size on both axes.
         If obj.Sprite.TotalSizeX > Me.Sprite.TotalSizeX * 0.9 Or obj.Sprite.TotalSizeY > Me.Sprite.TotalSizeY * 0.9 Then Return False
-        If obj.Power > 25 And Not obj.Sprite.IgnoreState Then Return False      'Certain objects can be held by certain characters.
+        If obj.Power > LARGE_ENEMY_THRESHOLD And Not obj.Sprite.IgnoreState Then Return False      'Certain objects can be held by certain characters.
         If Me.HoldingObject IsNot Nothing Then Return False     'can't lift while holding onto something
         If obj.FrozenTimer > 0 Then Return False
         Me.HoldingObject = obj
@@ -72,7 +72,7 @@ Public Class GTObject
         End If
         Me.HoldingObject.Movement = MOVEMENT_TYPE.FIXED
         Me.HoldingObject.JustThrownBy = Nothing
-        PlaySound("throw", X, Y, 0.95, 0.5)
+        PlaySound("throw", X, Y, SOUND_VOLUME, 0.5)
         If Me.HoldingObject.Sprite.Type = IMAGE_TYPE.SIMPLE Then    'if it's showing a still image, give it a tilt to help show it is being held
             Me.HoldingObject.Sprite.Rotation = 45
         End If
@@ -104,7 +104,7 @@ Public Class GTObject
             Dim angle As Double = GetAngle(X, Y, XX, YY)
             If XX <> Me.X Or YY <> Me.Y Then
                 If useDash Then
-                    PlaySound("dash", X, Y, 0.95, 0.5)
+                    PlaySound("dash", X, Y, SOUND_VOLUME, 0.5)
                     ' Angles above 180 point upward (270 is UP in LookAt), so an upward or
                     ' grounded dash is turned into a flat one toward the target side.
                     If angle > 180 Or Me.State = OBJECT_STATE.STANDING Then    'throw back if mouse is on top, or if standing on ground
@@ -122,15 +122,15 @@ Public Class GTObject
                     End If
                     ' Dash launch is 1.25 times the normal throw factor of 6, giving 7.5; the
                     ' minor throw below uses 6 / 3 = 2.
-                    HoldingObject.XSpeed = moveToValueX(angle) * 6 * 1.25
-                    HoldingObject.YSpeed = moveToValueY(angle) * 6 * 1.25
+                    HoldingObject.XSpeed = moveToValueX(angle) * MAX_SPEED * 1.25
+                    HoldingObject.YSpeed = moveToValueY(angle) * MAX_SPEED * 1.25
                 ElseIf Not minorThrow Then
-                    If Not throwMe Then PlaySound("throw", X, Y, 0.95, 0.5)
-                    HoldingObject.XSpeed = moveToValueX(angle) * 6
-                    HoldingObject.YSpeed = moveToValueY(angle) * 6
+                    If Not throwMe Then PlaySound("throw", X, Y, SOUND_VOLUME, 0.5)
+                    HoldingObject.XSpeed = moveToValueX(angle) * MAX_SPEED
+                    HoldingObject.YSpeed = moveToValueY(angle) * MAX_SPEED
                 Else
-                    HoldingObject.XSpeed = moveToValueX(angle) * 6 / 3
-                    HoldingObject.YSpeed = moveToValueY(angle) * 6 / 3
+                    HoldingObject.XSpeed = moveToValueX(angle) * MAX_SPEED / 3
+                    HoldingObject.YSpeed = moveToValueY(angle) * MAX_SPEED / 3
                 End If
             Else                        'Drops it if given none
                 HoldingObject.XSpeed = 0
@@ -148,11 +148,11 @@ Public Class GTObject
                 ' Setting JumpsUsed to 2 leaves no mid-air jumps for any MaxJumpCount up to 2.
                 HoldingObject.JumpsUsed = 2
                 HoldingObject.DashThrow = True
-                HoldingObject.MinorThrowCounter = 30
+                HoldingObject.MinorThrowCounter = DASH_TIME
             ElseIf minorThrow Then
                 ' At 60 ticks per second, 45 ticks is 3/4 of a second and 30 ticks is half a
                 ' second.
-                HoldingObject.MinorThrowCounter = 45    'in 3/4 second the object will drop
+                HoldingObject.MinorThrowCounter = MINOR_THROW_TIME    'in 3/4 second the object will drop
             Else
                 HoldingObject.MinorThrowCounter = -1    'wont expire on own
             End If
@@ -186,7 +186,7 @@ Public Class GTObject
             Me._previousImageType = Me.Sprite.Type
             Me.Sprite.Type = IMAGE_TYPE.SIMPLE
             Me.Sprite.ChangeState(IMAGE_STATE.ROLLING)
-            Me.Sprite.UpdateSize(Me.Sprite.TotalSizeX, 40)
+            Me.Sprite.UpdateSize(Me.Sprite.TotalSizeX, ROLL_SIZE)
             Me.IsRolling = True
             Return True
         ElseIf useRoll = False And (Me.IsRolling Or force) Then
@@ -206,7 +206,7 @@ Public Class GTObject
                 ' Height goes from 40 to 80, so moving the centre up 20 keeps the bottom edge
                 ' where it was.
                 Me.Y -= 20
-                Me.Sprite.UpdateSize(Me.Sprite.TotalSizeX, 80)
+                Me.Sprite.UpdateSize(Me.Sprite.TotalSizeX, PLAYER_SIZE)
                 Me.IsRolling = False
                 Return True
             End If
@@ -222,9 +222,9 @@ Public Class GTObject
             Case BOUNDRY.LEFT
                 ' The hitbox is 45% of the sprite width and the full sprite height, centred on
                 ' X,Y. Example: X 100 and TotalSizeX 80 give left 82 and right 118.
-                Return Math.Round(Me.X - Me.Sprite.TotalSizeX * 0.45 / 2)
+                Return Math.Round(Me.X - Me.Sprite.TotalSizeX * FEATHER_OBJECT_EDGES / 2)
             Case BOUNDRY.RIGHT
-                Return Math.Round(Me.X + Me.Sprite.TotalSizeX * 0.45 / 2)
+                Return Math.Round(Me.X + Me.Sprite.TotalSizeX * FEATHER_OBJECT_EDGES / 2)
             Case BOUNDRY.TOP
                 Return Math.Round(Me.Y - Me.Sprite.TotalSizeY / 2)
         End Select
@@ -264,10 +264,10 @@ Public Class GTObject
         ' Tiles are 50 pixels square. The edges above are inset 6 pixels, so a tile touched only
         ' at a corner is not counted as floor, ceiling or wall. Example: left 82 and right 118 on
         ' the bottom side scan columns floor(88/50)=1 to floor(112/50)=2.
-        startX = Math.Floor(startX / 50)
-        startY = Math.Floor(startY / 50)
-        endX = Math.Floor(endX / 50)
-        endY = Math.Floor(endY / 50)
+        startX = Math.Floor(startX / TILE_SIZE)
+        startY = Math.Floor(startY / TILE_SIZE)
+        endX = Math.Floor(endX / TILE_SIZE)
+        endY = Math.Floor(endY / TILE_SIZE)
         ' The list is filled column by column, so item 0 is the leftmost or topmost tile. Callers
         ' use item 0 only for its row or column, which every tile in a one-sided scan shares.
         For tileX As Integer = startX To endX
@@ -297,7 +297,7 @@ Public Class GTObject
         ' Outside SWIMMING movement and without a swim suit, horizontal input in liquid is cut to
         ' 90%.
         If Me.Movement <> MOVEMENT_TYPE.SWIMMING And GentrieveGame.LoadedSector.GetTile(X, Y).Type = TILE_TYPE.LIQUID AndAlso Me.HaveSwimSuit = False Then
-            XX = XX * 0.9
+            XX = XX * WATER_X_MOVE_FRICTION
         ElseIf Me.Movement <> MOVEMENT_TYPE.FLYING And Me.State <> OBJECT_STATE.STANDING Then
             XX = XX * 1                       'not a flyer
         End If
@@ -316,7 +316,7 @@ Public Class GTObject
         End If
         If Me.State = OBJECT_STATE.SWIMMING AndAlso Me.HaveSwimSuit Then    'If swimming, jump means swim upwards
             Me.Move(0, -magnitude, True)
-            Me.JumpTimer = 15           'keep jumping as long as you hold the button!
+            Me.JumpTimer = JUMP_MAX_TIME           'keep jumping as long as you hold the button!
             Exit Sub
         End If
         ' While the button is held and JumpTimer is above 0, the rise speed is reset to -magnitude
@@ -333,7 +333,7 @@ Public Class GTObject
                 If Me Is GentrieveGame.PlayerActor Then PlaySound("jump", X, Y, 0.7, 0.5)
                 Me.Move(0, -magnitude, True)
                 Me.JumpsUsed += 1
-                Me.JumpTimer = 15
+                Me.JumpTimer = JUMP_MAX_TIME
             End If
         End If
     End Sub
@@ -414,25 +414,25 @@ Public Class GTObject
         GentrieveGame.PlayerActor = CType(Me, GTActor)
         ' Walking, roll toggle and unroll share one ElseIf chain, so roll keys are ignored while a
         ' walk key is held.
-        If GentrieveGame.KeyDown(CustomKey(1)) Then
-            Move(-0.275, 0, False)
-        ElseIf GentrieveGame.KeyDown(CustomKey(2)) Then
-            Move(0.275, 0, False)
-        ElseIf GentrieveGame.KeyPressed(CustomKey(3)) = 1 Then   'Toggle Rolling
+        If GentrieveGame.KeyDown(CustomKey(CUSTOM_KEY.MOVE_LEFT)) Then
+            Move(-DEFAULT_WALK_SPEED, 0, False)
+        ElseIf GentrieveGame.KeyDown(CustomKey(CUSTOM_KEY.MOVE_RIGHT)) Then
+            Move(DEFAULT_WALK_SPEED, 0, False)
+        ElseIf GentrieveGame.KeyPressed(CustomKey(CUSTOM_KEY.ROLLERBALL_TOGGLE)) = KEY_PRESSED Then   'Toggle Rolling
             SetRoll(Not IsRolling)
-        ElseIf GentrieveGame.KeyPressed(CustomKey(8)) = 1 And IsRolling Then
+        ElseIf GentrieveGame.KeyPressed(CustomKey(CUSTOM_KEY.AIM_UP)) = KEY_PRESSED And IsRolling Then
             SetRoll(False, False)
         End If
-        If GentrieveGame.KeyPressed(CustomKey(0)) = 1 Then
-            Jump(5, True)
-        ElseIf GentrieveGame.KeyDown(CustomKey(0)) Then
-            Jump(5, False)
+        If GentrieveGame.KeyPressed(CustomKey(CUSTOM_KEY.JUMP)) = KEY_PRESSED Then
+            Jump(DEFAULT_JUMP, True)
+        ElseIf GentrieveGame.KeyDown(CustomKey(CUSTOM_KEY.JUMP)) Then
+            Jump(DEFAULT_JUMP, False)
             _WkeyHeld = True
         ElseIf YSpeed < 0 And _WkeyHeld = True Then
             YSpeed = 0
             _WkeyHeld = False
         End If
-        If GentrieveGame.KeyPressed(CustomKey(12)) = 1 Then      'place portal
+        If GentrieveGame.KeyPressed(CustomKey(CUSTOM_KEY.PLACE_TELEPORTER)) = KEY_PRESSED Then      'place portal
             Dim tile As GTTile = GentrieveGame.LoadedSector.GetTile(Me.X, Me.Y)
             If GentrieveGame.PlayerActor.GetAbility(ITEM_TYPE.BIG_TELEPORTER) Is Nothing Then
                 GentrieveGame.GamePaused = True
@@ -450,7 +450,7 @@ Public Class GTObject
                 ' Timer ticks at 60 per second. Example: 5000 gives m = floor(5000/3600) = 1 and s
                 ' = floor(83.3) mod 60 = 23.
                 Dim m As Integer = Math.Floor(GentrieveGame.LoadedWorld.TeleportTimer / 3600)
-                Dim s As Integer = Math.Floor(GentrieveGame.LoadedWorld.TeleportTimer / 60) Mod 60
+                Dim s As Integer = Math.Floor(GentrieveGame.LoadedWorld.TeleportTimer / FRAME_RATE) Mod 60
                 GentrieveGame.GamePaused = True
                 GTMessage.ShowMessage("You must wait " & m.ToString("0") & " minutes and " & s.ToString("0") & " seconds before placing the portal.")
             ElseIf GentrieveGame.PlayerActor.Health / GentrieveGame.PlayerActor.MaxHealth < 0.6 Then
@@ -461,10 +461,10 @@ Public Class GTObject
                 GentrieveGame.LoadedWorld.TeleportX = Me.X
                 GentrieveGame.LoadedWorld.TeleportY = Me.Y
                 ' 14400 ticks is 4 minutes at 60 ticks per second.
-                GentrieveGame.LoadedWorld.TeleportTimer = 14400
-                PlaySound("portalvisit", X, Y, 0.95, 0.5)
+                GentrieveGame.LoadedWorld.TeleportTimer = PORTAL_COOLDOWN
+                PlaySound("portalvisit", X, Y, SOUND_VOLUME, 0.5)
             End If
-        ElseIf GentrieveGame.KeyPressed(CustomKey(13)) = 1 Then         'use portal
+        ElseIf GentrieveGame.KeyPressed(CustomKey(CUSTOM_KEY.USE_TELEPORTER)) = KEY_PRESSED Then         'use portal
             If GentrieveGame.PlayerActor.GetAbility(ITEM_TYPE.BIG_TELEPORTER) Is Nothing Then
                 GentrieveGame.GamePaused = True
                 GTMessage.ShowMessage("You do not have a personal teleporter.")
@@ -484,10 +484,10 @@ Public Class GTObject
                 GentrieveGame.SectorPortalUsed.TeleportX = GentrieveGame.LoadedWorld.TeleportX
                 GentrieveGame.SectorPortalUsed.TeleportY = GentrieveGame.LoadedWorld.TeleportY
                 GentrieveGame.SectorPortalUsed.SectorChangeIndex = GentrieveGame.LoadedWorld.TeleportSectorIndex
-                PlaySound("portalvisit", X, Y, 0.95, 0.5)
+                PlaySound("portalvisit", X, Y, SOUND_VOLUME, 0.5)
             End If
         End If
-        If GentrieveGame.KeyPressed(CustomKey(14)) = 1 Then              'Interact with object below player
+        If GentrieveGame.KeyPressed(CustomKey(CUSTOM_KEY.PICKUP_OBJECT)) = KEY_PRESSED Then              'Interact with object below player
             If Me.HoldingObject Is Nothing Then
                 For Each i In GentrieveGame.LoadedSector.AllActors
                     If i.CheckCollision(Me) Then
@@ -502,7 +502,7 @@ Public Class GTObject
         End If
 Movement:
         XNAMouse = Mouse.GetState()
-        If GentrieveGame.KeyDown(CustomKey(9)) Or GentrieveGame.KeyDown(CustomKey(10)) Or GentrieveGame.KeyDown(CustomKey(8)) Or GentrieveGame.KeyDown(CustomKey(11)) Then       'Aiming with keys
+        If GentrieveGame.KeyDown(CustomKey(CUSTOM_KEY.AIM_LEFT)) Or GentrieveGame.KeyDown(CustomKey(CUSTOM_KEY.AIM_RIGHT)) Or GentrieveGame.KeyDown(CustomKey(CUSTOM_KEY.AIM_UP)) Or GentrieveGame.KeyDown(CustomKey(CUSTOM_KEY.AIM_DOWN)) Then       'Aiming with keys
             ' The cursor is parked near the canvas's left edge and set to a cross, and below that
             ' cross is read as the sign that the game has focus.
             If Cursor.Position.X > GentrieveGame.GameCanvas.Location.X + 5 Or Cursor.Position.X < GentrieveGame.GameCanvas.Location.X + 3 Then
@@ -513,10 +513,10 @@ Movement:
             ' the way the sprite faces. Pressing two keys at once, each ±45, gives a diagonal.
             GentrieveGame.KeyboardAimX = IIf(GentrieveGame.PlayerActor.Sprite.Direction(1) = SpriteEffects.None, -0.5, 0.5)         'look where you're facing if no other direction is chosen
             GentrieveGame.KeyboardAimY = 0
-            If GentrieveGame.KeyDown(CustomKey(9)) Then GentrieveGame.KeyboardAimX -= 45 'using keyboard aiming, shoot left
-            If GentrieveGame.KeyDown(CustomKey(10)) Then GentrieveGame.KeyboardAimX += 45 'using keyboard aiming, shoot right
-            If GentrieveGame.KeyDown(CustomKey(8)) Then GentrieveGame.KeyboardAimY -= 45 'using keyboard aiming, shoot up
-            If GentrieveGame.KeyDown(CustomKey(11)) Then GentrieveGame.KeyboardAimY += 45 'using keyboard aiming, shoot down
+            If GentrieveGame.KeyDown(CustomKey(CUSTOM_KEY.AIM_LEFT)) Then GentrieveGame.KeyboardAimX -= 45 'using keyboard aiming, shoot left
+            If GentrieveGame.KeyDown(CustomKey(CUSTOM_KEY.AIM_RIGHT)) Then GentrieveGame.KeyboardAimX += 45 'using keyboard aiming, shoot right
+            If GentrieveGame.KeyDown(CustomKey(CUSTOM_KEY.AIM_UP)) Then GentrieveGame.KeyboardAimY -= 45 'using keyboard aiming, shoot up
+            If GentrieveGame.KeyDown(CustomKey(CUSTOM_KEY.AIM_DOWN)) Then GentrieveGame.KeyboardAimY += 45 'using keyboard aiming, shoot down
         End If
         If Cursor.Current = Cursors.Cross Then                                          'Is game focused
             GentrieveGame.GameCanvas.Select()                 'select game canvas so the pc box doesn't scroll with arrow keys
@@ -530,10 +530,10 @@ Movement:
                     LookAt(GetMousePosX(), GetMousePosY())
                 End If
             End If
-            If XNAMouse.LeftButton = Microsoft.Xna.Framework.Input.ButtonState.Pressed Or GentrieveGame.KeyDown(CustomKey(6)) = True Then
+            If XNAMouse.LeftButton = Microsoft.Xna.Framework.Input.ButtonState.Pressed Or GentrieveGame.KeyDown(CustomKey(CUSTOM_KEY.FIRE_PRIMARY)) = True Then
                 ' A new press is found by comparing with last tick's mouse state or by KeyPressed.
                 ' A button that is still held charges instead of firing.
-                If XNAMouseOld.LeftButton = Microsoft.Xna.Framework.Input.ButtonState.Released And GentrieveGame.KeyDown(CustomKey(6)) = False Or GentrieveGame.KeyPressed(CustomKey(6)) = 1 Then
+                If XNAMouseOld.LeftButton = Microsoft.Xna.Framework.Input.ButtonState.Released And GentrieveGame.KeyDown(CustomKey(CUSTOM_KEY.FIRE_PRIMARY)) = False Or GentrieveGame.KeyPressed(CustomKey(CUSTOM_KEY.FIRE_PRIMARY)) = KEY_PRESSED Then
                     'fire LEFT CLICK weapon
                     If Me.HoldingObject IsNot Nothing Then
                         If GentrieveGame.KeyboardAimX = 0 Then
@@ -543,7 +543,7 @@ Movement:
                         End If
                     Else
                         If IsRolling = False Then
-                            GTProjectile.Fire(CType(Me, GTActor), GentrieveGame.MouseAction(0), GetMousePosX, GetMousePosY, 1, 0, 0, SHOT_TARGET.EVERYONE, True, False)
+                            GTProjectile.Fire(CType(Me, GTActor), GentrieveGame.MouseAction(PRIMARY_ACTION), GetMousePosX, GetMousePosY, 1, 0, 0, SHOT_TARGET.EVERYONE, True, False)
                         Else
                             GTProjectile.Fire(CType(Me, GTActor), GentrieveGame.PlayerActor.GetAbility(ITEM_TYPE.BIG_WEAP_BOMB), GetMousePosX, GetMousePosY, 1, 0, 0, SHOT_TARGET.EVERYONE, True, False)
                         End If
@@ -552,19 +552,19 @@ Movement:
                 Else
                     Dim chargeMultiplier As Double = 1
                     If GentrieveGame.EndGame Then chargeMultiplier = 2.5                            'show charge bar fills at 150% as fast while in end game
-                    GentrieveGame.PlayerActor.ChargeShot(GentrieveGame.MouseAction(0), False, GetMousePosX, GetMousePosY, chargeMultiplier)                           'Make the left click weapon charge
+                    GentrieveGame.PlayerActor.ChargeShot(GentrieveGame.MouseAction(PRIMARY_ACTION), False, GetMousePosX, GetMousePosY, chargeMultiplier)                           'Make the left click weapon charge
                     ' Each button sets its own flag and clears the other's, so the idle button's
                     ' compress call below is skipped while the other one charges.
-                    Me._usingCharge(0) = True
-                    Me._usingCharge(1) = False
+                    Me._usingCharge(PRIMARY_ACTION) = True
+                    Me._usingCharge(SECONDARY_ACTION) = False
                 End If
-            ElseIf _usingCharge(1) = False Then
-                GentrieveGame.PlayerActor.ChargeShot(GentrieveGame.MouseAction(0), True, GetMousePosX, GetMousePosY, 1)                      'If not firing, compress the other charge meters
+            ElseIf _usingCharge(SECONDARY_ACTION) = False Then
+                GentrieveGame.PlayerActor.ChargeShot(GentrieveGame.MouseAction(PRIMARY_ACTION), True, GetMousePosX, GetMousePosY, 1)                      'If not firing, compress the other charge meters
             End If
 
             'Fire RIGHT CLICK weapon
-            If XNAMouse.RightButton = Microsoft.Xna.Framework.Input.ButtonState.Pressed Or GentrieveGame.KeyDown(CustomKey(7)) = True Then
-                If XNAMouseOld.RightButton = Microsoft.Xna.Framework.Input.ButtonState.Released And GentrieveGame.KeyDown(CustomKey(7)) = False Or GentrieveGame.KeyPressed(CustomKey(7)) = 1 Then
+            If XNAMouse.RightButton = Microsoft.Xna.Framework.Input.ButtonState.Pressed Or GentrieveGame.KeyDown(CustomKey(CUSTOM_KEY.FIRE_SECONDARY)) = True Then
+                If XNAMouseOld.RightButton = Microsoft.Xna.Framework.Input.ButtonState.Released And GentrieveGame.KeyDown(CustomKey(CUSTOM_KEY.FIRE_SECONDARY)) = False Or GentrieveGame.KeyPressed(CustomKey(CUSTOM_KEY.FIRE_SECONDARY)) = KEY_PRESSED Then
                     'fire RIGHT CLICK weapon
                     If Me.HoldingObject IsNot Nothing Then
                         If GentrieveGame.KeyboardAimX = 0 Then
@@ -574,7 +574,7 @@ Movement:
                         End If
                     Else
                         If IsRolling = False Then
-                            GTProjectile.Fire(CType(Me, GTActor), GentrieveGame.MouseAction(1), GetMousePosX, GetMousePosY, 1, 0, 0, SHOT_TARGET.EVERYONE, True, False)
+                            GTProjectile.Fire(CType(Me, GTActor), GentrieveGame.MouseAction(SECONDARY_ACTION), GetMousePosX, GetMousePosY, 1, 0, 0, SHOT_TARGET.EVERYONE, True, False)
                         Else
                             GTProjectile.Fire(CType(Me, GTActor), GentrieveGame.PlayerActor.GetAbility(ITEM_TYPE.BIG_WEAP_SUPER_BOMB), GetMousePosX, GetMousePosY, 1, 0, 0, SHOT_TARGET.EVERYONE, True, False)
                         End If
@@ -584,17 +584,17 @@ Movement:
                 Else
                     Dim chargeMultiplier As Double = 1
                     If GentrieveGame.EndGame Then chargeMultiplier = 2.5                'show charge bar fills at 150% as fast while in end game
-                    GentrieveGame.PlayerActor.ChargeShot(GentrieveGame.MouseAction(1), False, GetMousePosX, GetMousePosY, chargeMultiplier)
-                    Me._usingCharge(1) = True
-                    Me._usingCharge(0) = False
+                    GentrieveGame.PlayerActor.ChargeShot(GentrieveGame.MouseAction(SECONDARY_ACTION), False, GetMousePosX, GetMousePosY, chargeMultiplier)
+                    Me._usingCharge(SECONDARY_ACTION) = True
+                    Me._usingCharge(PRIMARY_ACTION) = False
                 End If
-            ElseIf _usingCharge(0) = False Then
-                GentrieveGame.PlayerActor.ChargeShot(GentrieveGame.MouseAction(1), True, GetMousePosX, GetMousePosY, 1)                  'If not firing, compress the other charge meters
+            ElseIf _usingCharge(PRIMARY_ACTION) = False Then
+                GentrieveGame.PlayerActor.ChargeShot(GentrieveGame.MouseAction(SECONDARY_ACTION), True, GetMousePosX, GetMousePosY, 1)                  'If not firing, compress the other charge meters
             End If
         Else            'Game not focused, stop major charged shots
             ' Once the charge reaches 2.15, the cursor is kept within 5 pixels inside the canvas,
             ' worked out from the window's border and title bar sizes.
-            If GentrieveGame.PlayerActor.ChargedShot >= 2.15 Then
+            If GentrieveGame.PlayerActor.ChargedShot >= CHARGE_THRESHOLD Then
                 Dim borderSize As Integer = (GentrieveGame.Size.Width - GentrieveGame.ClientSize.Width) / 2
                 Dim titlebarSize As Integer = GentrieveGame.Size.Height - GentrieveGame.ClientSize.Height - 2 * borderSize
                 Dim bottomBoundry As Integer = GentrieveGame.Location.Y + borderSize + titlebarSize + GentrieveGame.GameCanvas.Location.Y
@@ -632,10 +632,10 @@ Movement:
             If Me.IgnoreMaxSpeed = False Then
                 ' Caps speed at 6 pixels per tick on each axis. Faster launches are cut to 6
                 ' unless IgnoreMaxSpeed is set.
-                If Me.XSpeed > 6 Then Me.XSpeed = 6
-                If Me.XSpeed < -6 Then Me.XSpeed = -6
-                If Me.YSpeed > 6 Then Me.YSpeed = 6
-                If Me.YSpeed < -6 Then Me.YSpeed = -6
+                If Me.XSpeed > MAX_SPEED Then Me.XSpeed = MAX_SPEED
+                If Me.XSpeed < -MAX_SPEED Then Me.XSpeed = -MAX_SPEED
+                If Me.YSpeed > MAX_SPEED Then Me.YSpeed = MAX_SPEED
+                If Me.YSpeed < -MAX_SPEED Then Me.YSpeed = -MAX_SPEED
             End If
             Me.X += Me.XSpeed
             Me.Y += Me.YSpeed
@@ -670,7 +670,7 @@ Movement:
                 ' Snaps the bottom edge exactly onto the top of the tile row, so it still floors
                 ' into that row next tick and the object stays standing. Example: row 3 and
                 ' TotalSizeY 80 give Y = 150 - 40 = 110 and a bottom edge of 150, which is row 3.
-                If Me.IgnoreMaxSpeed = False Then Me.Y = nearbyTiles(0).MyY * 50 - Me.Sprite.TotalSizeY / 2
+                If Me.IgnoreMaxSpeed = False Then Me.Y = nearbyTiles(0).MyY * TILE_SIZE - Me.Sprite.TotalSizeY / 2
                 If Me.Movement <> MOVEMENT_TYPE.BOUNCING Then
                     If Me.YSpeed > 0 Then
                         Me.YSpeed = 0
@@ -680,19 +680,19 @@ Movement:
                     ' at 6 rebounds at -3, then at -1.5.
                     Me.YSpeed = -Me.YSpeed * Me.BounceAmount
                     Me.RotationSpeed = Me.XSpeed
-                    If Me.SpriteType = SPRITE_TYPE.FULL And Math.Abs(Me.YSpeed) > 0.2 Then PlaySound("grenadebounce", X, Y, 0.95, 0.5)
+                    If Me.SpriteType = SPRITE_TYPE.FULL And Math.Abs(Me.YSpeed) > 0.2 Then PlaySound("grenadebounce", X, Y, SOUND_VOLUME, 0.5)
                 End If
                 If GentrieveGame.LoadedSector.GetTile(X, Y).Type = TILE_TYPE.LIQUID And Me.HaveSwimSuit = False Then
-                    Me.XSpeed *= 0.835            'underwater
+                    Me.XSpeed *= WATER_X_FRICTION            'underwater
                 ElseIf Me.IsRolling = False Then
                     ' Per-tick friction. With the walk input of 0.275 added each tick, top speed
                     ' settles at 0.275 / (1 - 0.91) ≈ 3.06. Rolling with 0.94 settles near 4.58.
-                    Me.XSpeed *= 0.91
+                    Me.XSpeed *= GROUND_FRICTION
                 Else
-                    Me.XSpeed *= 0.94             'inside ball
+                    Me.XSpeed *= ROLLING_FRICTION             'inside ball
                 End If
                 If wasState = OBJECT_STATE.FALLING And TypeOf (Me) Is GTActor Then
-                    PlaySound("jumpland", X, Y, 0.7 + 0.25 * (YSpeed / 6), 0.5)
+                    PlaySound("jumpland", X, Y, 0.7 + 0.25 * (YSpeed / MAX_SPEED), 0.5)
                 End If
                 Me.JumpsUsed = 0
                 If Me.IsRolling = False Then
@@ -727,11 +727,11 @@ Movement:
                 If Me.JumpsUsed = 0 Then Me.JumpsUsed = 1
                 ' Gravity is 0.125 per tick. Flying and fixed objects get none; bouncing objects
                 ' do.
-                If Not (Me.Movement = MOVEMENT_TYPE.FIXED Or Me.Movement = MOVEMENT_TYPE.FLYING) Then Me.Move(0, 0.125)
+                If Not (Me.Movement = MOVEMENT_TYPE.FIXED Or Me.Movement = MOVEMENT_TYPE.FLYING) Then Me.Move(0, GRAVITY)
                 If wasState = OBJECT_STATE.FALLING And Me.State = OBJECT_STATE.SWIMMING And TypeOf (Me) Is GTActor Then
                     ' Volume scales from 0.4 to 0.95 with entry speed. Example: YSpeed 3 gives 0.4
                     ' + 0.55 * 0.5 = 0.675.
-                    PlaySound("splash", X, Me.GetBoundries(BOUNDRY.BOTTOM), 0.4 + (0.95 - 0.4) * (YSpeed / 6), 0.5)
+                    PlaySound("splash", X, Me.GetBoundries(BOUNDRY.BOTTOM), 0.4 + (SOUND_VOLUME - 0.4) * (YSpeed / MAX_SPEED), 0.5)
                     If wasSwimDamage = False Then
                         GTProjectile.CauseExplosion(Me.X, Me.GetBoundries(BOUNDRY.BOTTOM), 4, 0, WEAPON_TYPE.WATER, Me.Sprite.TotalSizeX / 2, 0, SHOT_TARGET.NOBODY)
                     ElseIf wasSwimDamage = True Then
@@ -741,13 +741,13 @@ Movement:
                 If Me.IsRolling = False Then Me.Sprite.ChangeState(IMAGE_STATE.JUMPING, section)
                 If Me.State = OBJECT_STATE.SWIMMING And (Me.IgnoreFriction = False Or Me.Movement = MOVEMENT_TYPE.BOUNCING) Then  'underwater & in water = lots of friction
                     If Me.HaveSwimSuit = False Then
-                        Me.XSpeed *= 0.835
-                        Me.YSpeed *= 0.95
+                        Me.XSpeed *= WATER_X_FRICTION
+                        Me.YSpeed *= WATER_Y_FRICTION
                     Else
                         Me.XSpeed *= 0.91
                     End If
                 ElseIf Me.IgnoreFriction = False Then
-                    Me.XSpeed *= 0.91                             'Less friction in the air
+                    Me.XSpeed *= AIR_FRICTION                             'Less friction in the air
                 End If
             End If
 
@@ -760,13 +760,13 @@ Movement:
                     Else
                         Me.XSpeed = -(Me.XSpeed * Me.BounceAmount)
                         Me.RotationSpeed = Me.XSpeed
-                        If Me.SpriteType = SPRITE_TYPE.FULL And Math.Abs(Me.XSpeed) > 0.2 Then PlaySound("grenadebounce", X, Y, 0.95, 0.5)
+                        If Me.SpriteType = SPRITE_TYPE.FULL And Math.Abs(Me.XSpeed) > 0.2 Then PlaySound("grenadebounce", X, Y, SOUND_VOLUME, 0.5)
                     End If
                     ' Puts the left edge one pixel inside the wall column, so the wall is still
                     ' detected next tick; the XSpeed < 0 check stops that from blocking movement
                     ' away from it. Example: MyX 2 and TotalSizeX 80 give X = 150 + 18 - 1 = 167
                     ' and a left edge of 149, which is column 2.
-                    If Me.IgnoreMaxSpeed = False Then Me.X = (nearbyLeft(0).MyX + 1) * 50 + Me.Sprite.TotalSizeX * 0.45 / 2 - 1
+                    If Me.IgnoreMaxSpeed = False Then Me.X = (nearbyLeft(0).MyX + 1) * TILE_SIZE + Me.Sprite.TotalSizeX * FEATHER_OBJECT_EDGES / 2 - 1
                     Update = nearbyLeft(0)
                     Exit For
                 End If
@@ -779,9 +779,9 @@ Movement:
                     Else
                         Me.XSpeed = -(Me.XSpeed * Me.BounceAmount)
                         Me.RotationSpeed = Me.XSpeed
-                        If Me.SpriteType = SPRITE_TYPE.FULL And Math.Abs(Me.XSpeed) > 0.2 Then PlaySound("grenadebounce", X, Y, 0.95, 0.5)
+                        If Me.SpriteType = SPRITE_TYPE.FULL And Math.Abs(Me.XSpeed) > 0.2 Then PlaySound("grenadebounce", X, Y, SOUND_VOLUME, 0.5)
                     End If
-                    If Me.IgnoreMaxSpeed = False Then Me.X = nearbyRight(0).MyX * 50 - Me.Sprite.TotalSizeX * 0.45 / 2
+                    If Me.IgnoreMaxSpeed = False Then Me.X = nearbyRight(0).MyX * TILE_SIZE - Me.Sprite.TotalSizeX * FEATHER_OBJECT_EDGES / 2
                     Update = nearbyRight(0)
                     Exit For
                 End If
@@ -795,13 +795,13 @@ Movement:
                     Else
                         Me.YSpeed = -(Me.YSpeed * Me.BounceAmount)
                         Me.RotationSpeed = Me.XSpeed
-                        If Me.SpriteType = SPRITE_TYPE.FULL And Math.Abs(Me.YSpeed) > 0.2 Then PlaySound("grenadebounce", X, Y, 0.95, 0.5)
+                        If Me.SpriteType = SPRITE_TYPE.FULL And Math.Abs(Me.YSpeed) > 0.2 Then PlaySound("grenadebounce", X, Y, SOUND_VOLUME, 0.5)
                     End If
                     ' Pushes the top edge one pixel below the ceiling row, because this loop has
                     ' no speed check and would keep firing if the edge stayed inside it. Example:
                     ' MyY 1 and TotalSizeY 80 give Y = 100 + 40 + 1 = 141 and a top edge of 101,
                     ' which is row 2.
-                    If Me.IgnoreMaxSpeed = False Then Me.Y = (nearbyTop(0).MyY + 1) * 50 + Me.Sprite.TotalSizeY / 2 + 1
+                    If Me.IgnoreMaxSpeed = False Then Me.Y = (nearbyTop(0).MyY + 1) * TILE_SIZE + Me.Sprite.TotalSizeY / 2 + 1
                     Update = nearbyTop(0)
                     Exit For
                 End If
@@ -839,7 +839,7 @@ Movement:
                     ElseIf a Is Me.JustThrownBy Then
                     ElseIf a.Sprite.Fade = 0 AndAlso a.CheckCollision(Me) Then   'if hits a character but not the one who cast it
                         If Me.DashThrow = True Then
-                            a.Damage(1.25, DAMAGE_EFFECT.NONE)                                                              'the damage should be per second divided by 3/4 (the life of a minor throw)
+                            a.Damage(DASH_DAMAGE, DAMAGE_EFFECT.NONE)                                                              'the damage should be per second divided by 3/4 (the life of a minor throw)
                             a.ThrowObject(a.X + Me.XSpeed, a.Y + Me.YSpeed, True)                       'throw the target objects weight
                         Else
                             ' Damage grows with impact speed, with a floor of half. Example: Power
@@ -848,7 +848,7 @@ Movement:
                             ' weakens each further hit.
                             Dim speedMultiplier As Double = Math.Sqrt((Me.XSpeed ^ 2) + (Me.YSpeed ^ 2)) / 4
                             If speedMultiplier < 0.5 Then speedMultiplier = 0.5
-                            Dim damageMultiplier As Double = CType(Me, GTActor).Power * 0.25 * speedMultiplier
+                            Dim damageMultiplier As Double = CType(Me, GTActor).Power * BUMP_DAMAGE_FACTOR * speedMultiplier
                             If a.FrozenTimer > 0 Then damageMultiplier *= 2
                             a.Damage(damageMultiplier, DAMAGE_EFFECT.WIGGLE)
                             Me.XSpeed /= 2
