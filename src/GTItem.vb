@@ -12,11 +12,11 @@ Imports Microsoft.Xna.Framework.Graphics
 #Region "Static Public"
     Public Shared Sub GenerateItemsFromDeadActor(ByRef actor As GTActor)
         'Drop items based on the Actor power
-        Dim TempNumOfDrops As Integer = 1 + Math.Floor(actor.Power / 10)
+        Dim TempNumOfDrops As Integer = 1 + Math.Floor(actor.Power / DROPS_PER_POWER)
         ' Rand.Next excludes its upper bound, so the divisor runs from 1 to ItemDropRate. For
         ' example, Power 25 gives 1 + 2 = 3 possible drops; a roll of 2 gives 1 drop and a roll of
         ' 4 gives 0.
-        Dim TempDrops As Integer = Math.Floor(TempNumOfDrops / CInt(Globals.Rand.Next(1, GentrieveGame.ItemDropRate + 1)))
+        Dim TempDrops As Integer = Math.Floor(TempNumOfDrops / Globals.Rand.Next(1, GentrieveGame.ItemDropRate + 1))
 
         'Return if zero drops at the end of all random mods
         If TempDrops = 0 Then Exit Sub
@@ -51,8 +51,8 @@ Imports Microsoft.Xna.Framework.Graphics
         ' same type.
         For i = 1 To TempDrops
             'Get random location near actor
-            CurX = actor.X + CInt(Globals.Rand.Next(-actor.Sprite.TotalSizeX * 0.25, actor.Sprite.TotalSizeX * 0.25))
-            CurY = actor.Y + CInt(Globals.Rand.Next(-actor.Sprite.TotalSizeY * 0.25, actor.Sprite.TotalSizeY * 0.25))
+            CurX = actor.X + Globals.Rand.Next(-actor.Sprite.TotalSizeX * 0.25, actor.Sprite.TotalSizeX * 0.25)
+            CurY = actor.Y + Globals.Rand.Next(-actor.Sprite.TotalSizeY * 0.25, actor.Sprite.TotalSizeY * 0.25)
 
             'Get random item
             CurItemType = NeededItems(Globals.Rand.Next(0, NeededItems.Count))
@@ -150,13 +150,13 @@ Imports Microsoft.Xna.Framework.Graphics
             GTI.ItemContainer = New GTSprite("itemcontainer", IMAGE_TYPE.SIMPLE)
             ' The item is drawn smaller than its container so the container frame shows around it.
             GTI.Sprite.UpdateSize(35, 45)
-            GTI.ItemContainer.UpdateSize(45, 56)
+            GTI.ItemContainer.UpdateSize(BIG_ITEM_SIZE, 56)
 
             'Make the item stationary
             GTI.Movement = MOVEMENT_TYPE.STATIONARY
         Else
             'Make item dimensions
-            GTI.Sprite.UpdateSize(20, 25)
+            GTI.Sprite.UpdateSize(SMALL_ITEM_SIZE, 25)
 
             'Make the item fixed moving
             GTI.Movement = MOVEMENT_TYPE.FIXED
