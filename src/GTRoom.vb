@@ -126,7 +126,7 @@ Public Class GTRoom
                         ' solid tile found below them. If none is found, the loop tries again.
                         Dim yToUse As GTTile = sector.GetBlockInLOS(obj.X, obj.GetBoundries(BOUNDRY.BOTTOM), _
                                                                     obj.X, obj.GetBoundries(BOUNDRY.BOTTOM) + 100, _
-                                                                    TILE_SIZE * 17, TypeOf obj Is GTItem)
+                                                                    DEFAULT_LOS_DISTANCE, TypeOf obj Is GTItem)
                         If yToUse Is Nothing = False AndAlso yToUse.Type = TILE_TYPE.SOLID Then
                             ' This rests the object's bottom edge on top of that tile.
                             obj.Y = yToUse.MyY * TILE_SIZE - obj.Sprite.TotalSizeY / 2
@@ -163,8 +163,8 @@ Done:
 
     Public Function CollidesWith(ByRef otherRoom As GTRoom) As Boolean
         ' A room reaching outside the 0 to 150 tile area counts as colliding with everything.
-        If X < 0 Or Y < 0 Or X + SizeX > 150 Or Y + SizeY > 150 Then Return True
-        If otherRoom.X < 0 Or otherRoom.Y < 0 Or otherRoom.X + otherRoom.SizeX > 150 Or otherRoom.Y + otherRoom.SizeY > 150 Then Return True
+        If X < 0 Or Y < 0 Or X + SizeX > SECTOR_SIZE_TILES Or Y + SizeY > SECTOR_SIZE_TILES Then Return True
+        If otherRoom.X < 0 Or otherRoom.Y < 0 Or otherRoom.X + otherRoom.SizeX > SECTOR_SIZE_TILES Or otherRoom.Y + otherRoom.SizeY > SECTOR_SIZE_TILES Then Return True
         ' The comparisons are strict, so rooms that only share an edge do not collide. For
         ' example, X = 0 with SizeX = 10 and X = 10 do not overlap.
         If X + SizeX > otherRoom.X And X < otherRoom.X + otherRoom.SizeX And _

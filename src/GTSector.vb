@@ -31,9 +31,9 @@ Public Class GTSector
     ''' colours and song.
     ''' </summary>
     Sub New()
-        Tiles = New GTTile(150, 150) {}
-        For i As Integer = 0 To 150
-            For j As Integer = 0 To 150
+        Tiles = New GTTile(SECTOR_SIZE_TILES, SECTOR_SIZE_TILES) {}
+        For i As Integer = 0 To SECTOR_SIZE_TILES
+            For j As Integer = 0 To SECTOR_SIZE_TILES
                 Tiles(i, j) = New GTTile(i, j)
             Next
         Next
@@ -104,10 +104,10 @@ Public Class GTSector
     ''' </summary>
     Function GetTiles(XX As Double, YY As Double, XX2 As Double, YY2 As Double) As List(Of GTTile)
         Dim lList As New List(Of GTTile)
-        XX /= 50
-        YY /= 50
-        XX2 /= 50
-        YY2 /= 50
+        XX /= TILE_SIZE
+        YY /= TILE_SIZE
+        XX2 /= TILE_SIZE
+        YY2 /= TILE_SIZE
         For X As Integer = Math.Floor(XX) To Math.Floor(XX2)
             For Y As Integer = Math.Floor(YY) To Math.Floor(YY2)
                 lList.Add(GetTile(X, Y))
@@ -343,7 +343,7 @@ Public Class GTSector
             Loop
         End If
     End Sub
-    Function LineOfSight(X1 As Double, Y1 As Double, X2 As Double, Y2 As Double, Optional MaxDistance As Double = 850, Optional ignoreSpikes As Boolean = False) As TILE_TYPE
+    Function LineOfSight(X1 As Double, Y1 As Double, X2 As Double, Y2 As Double, Optional MaxDistance As Double = DEFAULT_LOS_DISTANCE, Optional ignoreSpikes As Boolean = False) As TILE_TYPE
         Dim r As GTTile = GetBlockInLOS(X1, Y1, X2, Y2, MaxDistance, ignoreSpikes)
         If r Is Nothing Then Return TILE_TYPE.AIR
         Return r.Type
@@ -353,7 +353,7 @@ Public Class GTSector
     ''' when the path is clear and the first solid tile otherwise. Past MaxDistance it returns the
     ''' corner tile at 0,0 without walking.
     ''' </summary>
-    Function GetBlockInLOS(X1 As Double, Y1 As Double, X2 As Double, Y2 As Double, Optional MaxDistance As Double = 850, Optional ignoreSpikes As Boolean = False) As GTTile
+    Function GetBlockInLOS(X1 As Double, Y1 As Double, X2 As Double, Y2 As Double, Optional MaxDistance As Double = DEFAULT_LOS_DISTANCE, Optional ignoreSpikes As Boolean = False) As GTTile
         Dim VV As Double = Globals.Distance(X1, Y1, X2, Y2)
         If VV > MaxDistance Then Return GetTile(0, 0)
         Dim V2 As Vector2 = New Vector2(X1, Y1)
@@ -414,20 +414,20 @@ Public Class GTSector
     Function GetTile(X As Integer, Y As Integer) As GTTile
         If X < 0 Then X = 0
         If Y < 0 Then Y = 0
-        If X > 150 Then X = 150
-        If Y > 150 Then Y = 150
+        If X > SECTOR_SIZE_TILES Then X = SECTOR_SIZE_TILES
+        If Y > SECTOR_SIZE_TILES Then Y = SECTOR_SIZE_TILES
         Return Tiles(X, Y)
     End Function
     ''' <summary>
     ''' Pixel overload: 50 pixels per tile, so pixel 120 maps to tile 2.
     ''' </summary>
     Function GetTile(X As Double, Y As Double) As GTTile
-        X /= 50
-        Y /= 50
+        X /= TILE_SIZE
+        Y /= TILE_SIZE
         If X < 0 Then X = 0
         If Y < 0 Then Y = 0
-        If X > 150 Then X = 150
-        If Y > 150 Then Y = 150
+        If X > SECTOR_SIZE_TILES Then X = SECTOR_SIZE_TILES
+        If Y > SECTOR_SIZE_TILES Then Y = SECTOR_SIZE_TILES
         Return Tiles(Math.Floor(X), Math.Floor(Y))
     End Function
     Sub RenderBackground(ByRef SB As SpriteBatch)
@@ -437,16 +437,16 @@ Public Class GTSector
         End If
         ' The background scrolls at half the canvas speed and snaps to 150-pixel cells. An offset
         ' of 500 gives 250 and a shift of 100.
-        Dim ToMatch As Double = GentrieveGame.CanvasOffsetX / 2 Mod 150
-        Dim ToMatchY As Double = GentrieveGame.CanvasOffsetY / 2 Mod 150
-        For X = 0 To 1150 Step 150
-            For Y = 0 To 950 Step 150
+        Dim ToMatch As Double = GentrieveGame.CanvasOffsetX / 2 Mod BG_TILE_SIZE
+        Dim ToMatchY As Double = GentrieveGame.CanvasOffsetY / 2 Mod BG_TILE_SIZE
+        For X = 0 To 1150 Step BG_TILE_SIZE
+            For Y = 0 To 950 Step BG_TILE_SIZE
                 ' BGTile2 fills every third column and every second row of the scrolled grid.
                 ' BGTile2 must be set whenever BGTile is.
-                If Math.Ceiling(X + (GentrieveGame.CanvasOffsetX / 2) - ToMatch) Mod 450 < 150 And Math.Ceiling(Y + (GentrieveGame.CanvasOffsetY / 2) - ToMatchY) Mod 300 < 150 Then
-                    SB.Draw(GentrieveGame.LoadedSector.BGTile2.TileImage, New Rectangle(X - ToMatch, Y - ToMatchY, 150, 150), GentrieveGame.LoadedSector.BackColor)
+                If Math.Ceiling(X + (GentrieveGame.CanvasOffsetX / 2) - ToMatch) Mod 450 < BG_TILE_SIZE And Math.Ceiling(Y + (GentrieveGame.CanvasOffsetY / 2) - ToMatchY) Mod 300 < BG_TILE_SIZE Then
+                    SB.Draw(GentrieveGame.LoadedSector.BGTile2.TileImage, New Rectangle(X - ToMatch, Y - ToMatchY, BG_TILE_SIZE, BG_TILE_SIZE), GentrieveGame.LoadedSector.BackColor)
                 Else
-                    SB.Draw(GentrieveGame.LoadedSector.BGTile.TileImage, New Rectangle(X - ToMatch, Y - ToMatchY, 150, 150), GentrieveGame.LoadedSector.BackColor)
+                    SB.Draw(GentrieveGame.LoadedSector.BGTile.TileImage, New Rectangle(X - ToMatch, Y - ToMatchY, BG_TILE_SIZE, BG_TILE_SIZE), GentrieveGame.LoadedSector.BackColor)
                 End If
             Next
         Next
@@ -454,19 +454,19 @@ Public Class GTSector
     Sub Render(ByRef SB As SpriteBatch)
         ' Starts one tile before the view and covers 22 columns by 18 rows of 50-pixel tiles. The
         ' end values are not clamped here.
-        Dim StartX As Integer = (GentrieveGame.CanvasOffsetX / 50) - 1
-        Dim StartY As Integer = (GentrieveGame.CanvasOffsetY / 50) - 1
+        Dim StartX As Integer = (GentrieveGame.CanvasOffsetX / TILE_SIZE) - 1
+        Dim StartY As Integer = (GentrieveGame.CanvasOffsetY / TILE_SIZE) - 1
         Dim EndX As Integer = StartX + 20 + 1
         Dim EndY As Integer = StartY + 16 + 1
 
         If StartX < 0 Then StartX = 0
         If StartY < 0 Then StartY = 0
-        If StartX > 150 Then StartX = 150
-        If StartY > 150 Then StartY = 150
+        If StartX > SECTOR_SIZE_TILES Then StartX = SECTOR_SIZE_TILES
+        If StartY > SECTOR_SIZE_TILES Then StartY = SECTOR_SIZE_TILES
 
         For X = StartX To EndX
             For Y = StartY To EndY
-                GetTile(X, Y).Render(SB, (X * 50) - GentrieveGame.CanvasOffsetX, (Y * 50) - GentrieveGame.CanvasOffsetY)
+                GetTile(X, Y).Render(SB, (X * TILE_SIZE) - GentrieveGame.CanvasOffsetX, (Y * TILE_SIZE) - GentrieveGame.CanvasOffsetY)
             Next
         Next
     End Sub

@@ -63,7 +63,7 @@ Public Class GTTile
             Do 'we need to keep checking adjacent tiles
                 xxx += dirx : yyy += diry 'offset cords by dir
                 ' Coordinates 0 to 150 inclusive count as inside the sector.
-                If xxx < 0 Or yyy < 0 Or xxx > 150 Or yyy > 150 Then Exit Do 'make sure coord is in sector
+                If xxx < 0 Or yyy < 0 Or xxx > SECTOR_SIZE_TILES Or yyy > SECTOR_SIZE_TILES Then Exit Do 'make sure coord is in sector
                 otherTile = sector.GetTile(xxx, yyy) 'get tile
                 ' The scan only follows a straight, unbroken run from this tile. The first tile
                 ' with another name or destruction ends that direction.
@@ -221,7 +221,7 @@ Public Class GTTile
                     For Each act In GentrieveGame.LoadedSector.AllActors 'make sure no actor is in tile (even portions of the tile
                         ' Checks the tile's 50x50 pixel box. While any actor overlaps it the door
                         ' stays open for 68 more updates and checks again.
-                        If act.CheckCollision(Me.MyX * 50, Me.MyY * 50, (Me.MyX + 1) * 50, (Me.MyY + 1) * 50) Then TemporaryDestroyCnt = 68 : Exit Sub 'actor is in here, so DONT CLOSE but wait for a little longer
+                        If act.CheckCollision(Me.MyX * TILE_SIZE, Me.MyY * TILE_SIZE, (Me.MyX + 1) * TILE_SIZE, (Me.MyY + 1) * TILE_SIZE) Then TemporaryDestroyCnt = 68 : Exit Sub 'actor is in here, so DONT CLOSE but wait for a little longer
                     Next
                 End If
                 ' At 0.075 per update, fading from open to closed takes 14 updates (1 / 0.075 =
@@ -230,7 +230,7 @@ Public Class GTTile
                 Type = TILE_TYPE.SOLID : TemporaryDestroyCnt = 0 'close door
                 ' Only doors play a sound: tiles flagged BLOCK_AI or linked to others. And binds
                 ' tighter than Or, so the list checks are grouped together.
-                If Flags = TILE_FLAG.BLOCK_AI Or LinkedDestroy IsNot Nothing AndAlso LinkedDestroy.Count > 0 Then PlaySound("doorclose", Me.MyX * 50, Me.MyY * 50, 0.95, 0.5) 'play door closing sound
+                If Flags = TILE_FLAG.BLOCK_AI Or LinkedDestroy IsNot Nothing AndAlso LinkedDestroy.Count > 0 Then PlaySound("doorclose", Me.MyX * TILE_SIZE, Me.MyY * TILE_SIZE, SOUND_VOLUME, 0.5) 'play door closing sound
             End If
         End If
         ' Liquid tiles skip the fade step because Render fixes their fade each frame.
@@ -259,7 +259,7 @@ Public Class GTTile
                     Case 1 : otherTile = GentrieveGame.LoadedSector.GetTile(MyX - 1, MyY) 'check liquid left of tile
                     Case 2 : otherTile = GentrieveGame.LoadedSector.GetTile(MyX + 1, MyY) 'check liquid right of tile
                 End Select
-                If otherTile.Type = TILE_TYPE.LIQUID And otherTile.Flags <> TILE_FLAG.SECTOR_CHANGING Then SB.Draw(otherTile.TileImage, New XNA.Rectangle(X, Y, 50, 50), otherTile.Tint) : Exit Sub
+                If otherTile.Type = TILE_TYPE.LIQUID And otherTile.Flags <> TILE_FLAG.SECTOR_CHANGING Then SB.Draw(otherTile.TileImage, New XNA.Rectangle(X, Y, TILE_SIZE, TILE_SIZE), otherTile.Tint) : Exit Sub
             Next i
         End If
         If Visible = False Or Fade >= 1.0 Then Exit Sub 'if not visible, exit
@@ -270,12 +270,12 @@ Public Class GTTile
             ' The portal is always drawn half transparent and two tiles tall, starting one tile
             ' above its cell.
             Tint.A = 128
-            SB.Draw(TileImage, New XNA.Rectangle(X, Y - 50, 50, 100), Tint)
+            SB.Draw(TileImage, New XNA.Rectangle(X, Y - TILE_SIZE, TILE_SIZE, 100), Tint)
         Else
             If Not DrawFlipped Then 'draw the tile
-                SB.Draw(TileImage, New XNA.Rectangle(X, Y, 50, 50), Tint)
+                SB.Draw(TileImage, New XNA.Rectangle(X, Y, TILE_SIZE, TILE_SIZE), Tint)
             Else
-                SB.Draw(TileImage, New XNA.Rectangle(X, Y, 50, 50), Nothing, Tint, 0, Nothing, XNA.Graphics.SpriteEffects.FlipHorizontally, 0)
+                SB.Draw(TileImage, New XNA.Rectangle(X, Y, TILE_SIZE, TILE_SIZE), Nothing, Tint, 0, Nothing, XNA.Graphics.SpriteEffects.FlipHorizontally, 0)
             End If
         End If
     End Sub
@@ -300,13 +300,12 @@ Public Class GTTile
             FadeChange = 0.075
             Me.Type = TILE_TYPE.AIR 'change the type to nothing (so its air/liquid/door (etc))
             If GentrieveGame.LoadedSector.DestroyedTiles.Contains(Me) = False Then GentrieveGame.LoadedSector.DestroyedTiles.Add(Me)
-            ' At 54 updates a second, as the comment assumes, 270 updates is 5 seconds.
-            Me.TemporaryDestroyCnt = 5 * 54 'if the player shoots this door...destroy it for 5 seconds
+            Me.TemporaryDestroyCnt = TILE_TEMP_DESTROY_TIME 'if the player shoots this door...destroy it for 5 seconds
             ' After opening, any destruction other than these five shot types becomes NORMAL_SHOT.
             ' Such a tile can then be reopened by ordinary shots, and its tint follows the new
             ' type.
             If Destruction <> WEAPON_TYPE.ELECTRIC_SHOT And Destruction <> WEAPON_TYPE.NORMAL_SHOT And Destruction <> WEAPON_TYPE.ICE_SHOT And Destruction <> WEAPON_TYPE.FIRE_SHOT And Destruction <> WEAPON_TYPE.MUTLI_SUB_SHOT Then Destruction = WEAPON_TYPE.NORMAL_SHOT
-            If Flags = TILE_FLAG.BLOCK_AI Or (LinkedDestroy IsNot Nothing AndAlso LinkedDestroy.Count > 0) Then PlaySound("dooropen", Me.MyX * 50, Me.MyY * 50, 0.95, 0.5) 'play door opening sound
+            If Flags = TILE_FLAG.BLOCK_AI Or (LinkedDestroy IsNot Nothing AndAlso LinkedDestroy.Count > 0) Then PlaySound("dooropen", Me.MyX * TILE_SIZE, Me.MyY * TILE_SIZE, SOUND_VOLUME, 0.5) 'play door opening sound
             Me.Tint = GTSprite.GetWeaponTintColor(Me.Destruction)
             Me.WasDestroyed = True
             If LinkedDestroy IsNot Nothing Then
