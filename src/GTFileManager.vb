@@ -56,8 +56,8 @@ Public Class GTFileManager
         If player Is Nothing = False Then
             metafile = worldmetafile & "player.meta"
             metaWriter = New StreamWriter(metafile, False)
-            metaWriter.WriteLine(player.Abilities.IndexOf(GentrieveGame.MouseAction(0)))
-            metaWriter.WriteLine(player.Abilities.IndexOf(GentrieveGame.MouseAction(1)))
+            metaWriter.WriteLine(player.Abilities.IndexOf(GentrieveGame.MouseAction(PRIMARY_ACTION)))
+            metaWriter.WriteLine(player.Abilities.IndexOf(GentrieveGame.MouseAction(SECONDARY_ACTION)))
             metaWriter.WriteLine(world.TeleportX)
             metaWriter.WriteLine(world.TeleportY)
             metaWriter.WriteLine(world.TeleportSectorIndex)
@@ -105,8 +105,8 @@ Public Class GTFileManager
 
         Dim outStream As StreamWriter
         outStream = New StreamWriter(sectorFileName & ".tiles", False)
-        For i As Integer = 0 To 150
-            For j As Integer = 0 To 150
+        For i As Integer = 0 To SECTOR_SIZE_TILES
+            For j As Integer = 0 To SECTOR_SIZE_TILES
                 s.Tiles(i, j).SaveTile(outStream)
             Next
         Next
@@ -130,15 +130,15 @@ Public Class GTFileManager
             Dim worldFile As String = folder & "sector" & count.ToString & ".info"
             If File.Exists(worldFile) = False Then Exit While
 
-            Dim outStream As FileStream = New FileStream(worldFile, FileMode.Open)
-            Dim sector As GTSector = BinarySaver.Deserialize(outStream)
+            Dim infoStream As FileStream = New FileStream(worldFile, FileMode.Open)
+            Dim sector As GTSector = BinarySaver.Deserialize(infoStream)
             newWorld.AllSectors.Add(sector)
-            outStream.Close()
+            infoStream.Close()
 
             Dim inStream As New StreamReader(Path.GetDirectoryName(worldFile) & "\" & Path.GetFileNameWithoutExtension(worldFile) & ".tiles")
-            sector.Tiles = New GTTile(150, 150) {}
-            For i As Integer = 0 To 150
-                For j As Integer = 0 To 150
+            sector.Tiles = New GTTile(SECTOR_SIZE_TILES, SECTOR_SIZE_TILES) {}
+            For i As Integer = 0 To SECTOR_SIZE_TILES
+                For j As Integer = 0 To SECTOR_SIZE_TILES
                     Dim tile As New GTTile(i, j)
                     tile.LoadTile(inStream)
                     sector.Tiles(i, j) = tile
@@ -220,11 +220,11 @@ Public Class GTFileManager
             End If
             parser.Close()
             'set mouse controls
-            If mouse1 > -1 And mouse1 < GentrieveGame.PlayerActor.Abilities.Count Then GentrieveGame.MouseAction(0) = GentrieveGame.PlayerActor.Abilities(mouse1)
-            If mouse2 > -1 And mouse2 < GentrieveGame.PlayerActor.Abilities.Count Then GentrieveGame.MouseAction(1) = GentrieveGame.PlayerActor.Abilities(mouse2)
+            If mouse1 > -1 And mouse1 < GentrieveGame.PlayerActor.Abilities.Count Then GentrieveGame.MouseAction(PRIMARY_ACTION) = GentrieveGame.PlayerActor.Abilities(mouse1)
+            If mouse2 > -1 And mouse2 < GentrieveGame.PlayerActor.Abilities.Count Then GentrieveGame.MouseAction(SECONDARY_ACTION) = GentrieveGame.PlayerActor.Abilities(mouse2)
         Else
             'set mouse controls
-            GentrieveGame.MouseAction(0) = GentrieveGame.PlayerActor.Abilities(0)
+            GentrieveGame.MouseAction(PRIMARY_ACTION) = GentrieveGame.PlayerActor.Abilities(0)
         End If
 
         LoadingStatus(True, "Preparing World...")
@@ -239,8 +239,8 @@ Public Class GTFileManager
             For Each room As GTRoom In sector.AllRooms
                 room.PreparePortalLabel()
             Next
-            For i As Integer = 0 To 150
-                For j As Integer = 0 To 150
+            For i As Integer = 0 To SECTOR_SIZE_TILES
+                For j As Integer = 0 To SECTOR_SIZE_TILES
                     sector.Tiles(i, j).PrepareTile(sector, i, j)
                 Next
             Next
@@ -256,8 +256,8 @@ Public Class GTFileManager
 
         GentrieveGame.PlayerActor.Sprite.PrepareImage()
         If GentrieveGame.PlayerActor.IsRolling = True Then GentrieveGame.PlayerActor.SetRoll(False, True)
-        GentrieveGame.PlayerActor.X = (GentrieveGame.LoadedWorld.PortalTile.MyX * 50) + (GentrieveGame.PlayerActor.Sprite.TotalSizeX / 2)
-        GentrieveGame.PlayerActor.Y = (GentrieveGame.LoadedWorld.PortalTile.MyY * 50)
+        GentrieveGame.PlayerActor.X = (GentrieveGame.LoadedWorld.PortalTile.MyX * TILE_SIZE) + (GentrieveGame.PlayerActor.Sprite.TotalSizeX / 2)
+        GentrieveGame.PlayerActor.Y = (GentrieveGame.LoadedWorld.PortalTile.MyY * TILE_SIZE)
         GentrieveGame.PlayerActor.PrepareShieldObjects()
 
         GentrieveGame.PlayerActor.InsertInto(GentrieveGame.LoadedSector)

@@ -14,7 +14,7 @@ Partial Public Class GTWorld
         player.Sprite.Tint = Color.Orange
         player.MaxHealth = GentrieveGame.PlayerStartHealth
         player.Health = player.MaxHealth
-        GentrieveGame.MouseAction(0) = player.AddAbility(ITEM_TYPE.BIG_WEAP_POWER_SHOT)
+        GentrieveGame.MouseAction(PRIMARY_ACTION) = player.AddAbility(ITEM_TYPE.BIG_WEAP_POWER_SHOT)
 
         room.MoveObjToValidSpace(sector, player, False, True)
         Dim spot As GTTile = sector.GetTile(player.X - player.Sprite.TotalSizeX / 2, player.Y)
