@@ -65,7 +65,7 @@ Imports Microsoft.Xna.Framework.Audio
             End If
         Next
 
-        enemyNum = RoomMaxItemIndex(room) * 3
+        enemyNum = RoomMaxItemIndex(room) * ENEMY_INCREASE_PER_ITEM
         If bossRoom = True Then
             ' Low difficulty (a level of 8 or under) gives two bosses at double level. For
             ' example, index 2 gives level 6, and 18 < 25, so two bosses at level 12. Otherwise it
@@ -82,7 +82,7 @@ Imports Microsoft.Xna.Framework.Audio
             ' Random level from 70% up to 100%. For example, 9 gives 6 to 9.
             enemyNum = Rand.Next(Math.Floor(enemyNum * 0.7), enemyNum + 1)
             ' CInt rounds half to even: 375 open tiles give 8 and 325 give 6.
-            room.EnemyMaxCount = CInt(numTiles / 50)
+            room.EnemyMaxCount = CInt(numTiles / ENEMY_DENSITY)
             idx = Rand.Next(1, 3)
         End If
 
@@ -91,10 +91,10 @@ Imports Microsoft.Xna.Framework.Audio
             If bossRoom = False Then
                 ' Normal enemies lose 20% health and are capped at 45. Bosses gain 50%. Both are
                 ' floored at 1 so no enemy spawns dead.
-                enemy.MaxHealth = Math.Floor(enemy.MaxHealth * 0.8)
+                enemy.MaxHealth = Math.Floor(enemy.MaxHealth * GENERAL_ENEMY_HEALTH_SCALE)
                 If enemy.MaxHealth > 45 Then enemy.MaxHealth = 45
             Else
-                enemy.MaxHealth = Math.Ceiling(enemy.MaxHealth * 1.5)
+                enemy.MaxHealth = Math.Ceiling(enemy.MaxHealth * GENERAL_BOSS_HEALTH_SCALE)
             End If
             If enemy.MaxHealth < 1 Then enemy.MaxHealth = 1
             enemy.Health = enemy.MaxHealth
@@ -147,7 +147,6 @@ Imports Microsoft.Xna.Framework.Audio
 
     Private Function MakeDoorBlock(ByRef room As GTRoom, ByRef door As GTRoomPassage, ByRef toDoor As GTRoomPassage) As Boolean
         Dim rsector As GTSector = SectorForRoom(room)
-        Dim t1 As GTTile, t2 As GTTile
         If door.DoorDir = GTSector.DRAW_DIRECTION.DOWN Or door.DoorDir = GTSector.DRAW_DIRECTION.UP Then
             If door.DoorDir = toDoor.DoorDir Then
                 If door.DoorDir = GTSector.DRAW_DIRECTION.DOWN Then
@@ -729,7 +728,7 @@ tryAgain:
 
             PrepareRoomEnemies(room, False)
 
-            Dim itm As GTItem = GTItem.GenerateItem(sector, room.ProvidesItem, Rand.Next(Math.Ceiling((room.X + 1.5) * 50), Math.Ceiling((room.X + room.SizeX - 1.5) * 50)), Rand.Next(Math.Ceiling((room.Y + 1.5) * 50), Math.Ceiling((room.Y + room.SizeY - 1.5) * 50)))
+            Dim itm As GTItem = GTItem.GenerateItem(sector, room.ProvidesItem, Rand.Next(Math.Ceiling((room.X + 1.5) * TILE_SIZE), Math.Ceiling((room.X + room.SizeX - 1.5) * TILE_SIZE)), Rand.Next(Math.Ceiling((room.Y + 1.5) * TILE_SIZE), Math.Ceiling((room.Y + room.SizeY - 1.5) * TILE_SIZE)))
             room.MoveObjToValidSpace(sector, itm, room.ItemsRequired.Contains(ITEM_TYPE.BIG_LAVA_SUIT), False)
 
         End If
@@ -750,8 +749,8 @@ tryAgain:
         room.RoomDoors.Add(New GTRoomPassage(doorX, doorY, toRoom, mount, True, False, pt.SectorChangeIndex))
         Select Case mount
             Case GTSector.DRAW_DIRECTION.UP
-                pt.TeleportX = toX * 50
-                pt.TeleportY = ((toY + 1) * 50) - 80
+                pt.TeleportX = toX * TILE_SIZE
+                pt.TeleportY = ((toY + 1) * TILE_SIZE) - PLAYER_SIZE
                 sector.MakeDoor(doorX, doorY + 1, True, 3, WEAPON_TYPE.NONE, pt, False)
                 sector.GetTile(doorX - 2, doorY + 1).SetTile(sector.BasicFloor)
                 sector.GetTile(doorX + 2, doorY + 1).SetTile(sector.BasicFloor)
@@ -767,8 +766,8 @@ tryAgain:
                 Next
 
             Case GTSector.DRAW_DIRECTION.DOWN
-                pt.TeleportX = toX * 50
-                pt.TeleportY = (toY * 50) + 80
+                pt.TeleportX = toX * TILE_SIZE
+                pt.TeleportY = (toY * TILE_SIZE) + PLAYER_SIZE
                 sector.MakeDoor(doorX, doorY - 1, True, 3, WEAPON_TYPE.NONE, pt, False)
                 sector.GetTile(doorX - 2, doorY - 1).SetTile(sector.BasicFloor)
                 sector.GetTile(doorX + 2, doorY - 1).SetTile(sector.BasicFloor)
@@ -783,8 +782,8 @@ tryAgain:
                 Next
 
             Case GTSector.DRAW_DIRECTION.LEFT
-                pt.TeleportX = (toX - 1.5) * 50
-                pt.TeleportY = toY * 50
+                pt.TeleportX = (toX - 1.5) * TILE_SIZE
+                pt.TeleportY = toY * TILE_SIZE
                 sector.MakeDoor(doorX + 1, doorY, False, 3, WEAPON_TYPE.NONE, pt, False)
                 sector.GetTile(doorX + 1, doorY - 2).SetTile(sector.BasicFloor)
                 sector.GetTile(doorX + 1, doorY + 2).SetTile(sector.BasicFloor)
@@ -798,8 +797,8 @@ tryAgain:
                     tl.DoNotReplace = True
                 Next
             Case GTSector.DRAW_DIRECTION.RIGHT
-                pt.TeleportX = (toX + 2.5) * 50
-                pt.TeleportY = toY * 50
+                pt.TeleportX = (toX + 2.5) * TILE_SIZE
+                pt.TeleportY = toY * TILE_SIZE
                 sector.MakeDoor(doorX - 1, doorY, False, 3, WEAPON_TYPE.NONE, pt, False)
                 sector.GetTile(doorX - 1, doorY - 2).SetTile(sector.BasicFloor)
                 sector.GetTile(doorX - 1, doorY + 2).SetTile(sector.BasicFloor)
@@ -875,18 +874,18 @@ tryAgain:
         Next
 
         For n As Integer = 1 To branchRooms
-            Dim locatt As Integer = 50
+            Dim locatt As Integer = MAX_ROOM_ALLOCATE_ATTEMPTS
 GenerateNewDoor:
             loc = True
             ' Values 0 and 1 are the top and bottom edges, and 2 and 3 the left and right. A spot
             ' is rejected if any tile within 3 of it is destructible or a sector-change tile.
             Dim dir As Integer = Rand.Next(0, 4)
             Select Case dir
-                Case 0
+                Case GTSector.DRAW_DIRECTION.UP
                     If 16 >= room.SizeX Then
                         x = room.X + room.SizeX / 2
                     Else
-                        x = Rand.Next(room.X + 8, room.X + room.SizeX - 8)
+                        x = Rand.Next(room.X + DOOR_EDGES_BUFFER, room.X + room.SizeX - DOOR_EDGES_BUFFER)
                     End If
                     y = room.Y
                     For Each tl In oSector.GetTiles(x - 3, y, x + 3, y + 1)
@@ -894,11 +893,11 @@ GenerateNewDoor:
                             loc = False
                         End If
                     Next
-                Case 1
+                Case GTSector.DRAW_DIRECTION.DOWN
                     If 16 >= room.SizeX Then
                         x = room.X + room.SizeX / 2
                     Else
-                        x = Rand.Next(room.X + 8, room.X + room.SizeX - 8)
+                        x = Rand.Next(room.X + DOOR_EDGES_BUFFER, room.X + room.SizeX - DOOR_EDGES_BUFFER)
                     End If
                     y = room.Y + room.SizeY
                     For Each tl In oSector.GetTiles(x - 3, y - 1, x + 3, y)
@@ -906,24 +905,24 @@ GenerateNewDoor:
                             loc = False
                         End If
                     Next
-                Case 2
+                Case GTSector.DRAW_DIRECTION.LEFT
                     x = room.X
                     If 16 >= room.SizeY Then
                         y = room.Y + room.SizeY / 2
                     Else
-                        y = Rand.Next(room.Y + 8, room.Y + room.SizeY - 8)
+                        y = Rand.Next(room.Y + DOOR_EDGES_BUFFER, room.Y + room.SizeY - DOOR_EDGES_BUFFER)
                     End If
                     For Each tl In oSector.GetTiles(x, y - 3, x + 1, y + 3)
                         If tl.Destruction <> WEAPON_TYPE.NONE Or tl.Flags = TILE_FLAG.SECTOR_CHANGING Then
                             loc = False
                         End If
                     Next
-                Case 3
+                Case GTSector.DRAW_DIRECTION.RIGHT
                     x = room.X + room.SizeX
                     If 16 >= room.SizeY Then
                         y = room.Y + room.SizeY / 2
                     Else
-                        y = Rand.Next(room.Y + 8, room.Y + room.SizeY - 8)
+                        y = Rand.Next(room.Y + DOOR_EDGES_BUFFER, room.Y + room.SizeY - DOOR_EDGES_BUFFER)
                     End If
                     For Each tl In oSector.GetTiles(x - 1, y - 3, x, y + 3)
                         If tl.Destruction <> WEAPON_TYPE.NONE Or tl.Flags = TILE_FLAG.SECTOR_CHANGING Then
@@ -939,7 +938,7 @@ GenerateNewDoor:
                     ' becomes True and the room goes into a new sector. The first allocation here
                     ' takes the secret flag, which is then cleared so later branches are ordinary
                     ' rooms.
-                    nr = AllocateNewRoom(room, oSector, x, y, dir, locatt = 0, 19, 15, False)
+                    nr = AllocateNewRoom(room, oSector, x, y, dir, locatt = 0, MIN_ROOM_SIZE_X, MIN_ROOM_SIZE_Y, False)
                     If nr IsNot Nothing Then
                         nr.IsSecret = secretSector
                         secretSector = False
@@ -947,7 +946,7 @@ GenerateNewDoor:
                 ElseIf n = 2 Then
                     ' The second branch is a larger, fixed 25 by 20 room. A submerged source
                     ' forces it through a portal into a new sector.
-                    nr = AllocateNewRoom(room, oSector, x, y, dir, locatt = 0, 25, 20, room.IsSubmerged <> LIQUID_SUBMERGE.NONE)
+                    nr = AllocateNewRoom(room, oSector, x, y, dir, locatt = 0, TRANSITION_ROOM_SIZE_X, TRANSITION_ROOM_SIZE_Y, room.IsSubmerged <> LIQUID_SUBMERGE.NONE)
                 Else
                     nr = AllocateNewRoom(room, oSector, x, y, dir, locatt = 0, -1, -1, False)
                 End If
@@ -974,7 +973,7 @@ GenerateNewDoor:
                     ' Side passages into rollerball rooms are only 1 tile high. They are shifted
                     ' up one tile when the rollerball jump is also required, and down one
                     ' otherwise.
-                    If useBridge = False And nr.ItemsRequired.Contains(ITEM_TYPE.BIG_ROLLERBALL) And (dir = 2 Or dir = 3) Then
+                    If useBridge = False And nr.ItemsRequired.Contains(ITEM_TYPE.BIG_ROLLERBALL) And (dir = GTSector.DRAW_DIRECTION.LEFT Or dir = GTSector.DRAW_DIRECTION.RIGHT) Then
                         pheight = 1
                         Dim hasJump = nr.ItemsRequired.Contains(ITEM_TYPE.BIG_ROLLERBALL_JUMP)
                         Select Case hasJump
@@ -989,16 +988,16 @@ yOffsetEnd:
                     ' One in three passages gets a weapon door chosen by the new room. A bridge
                     ' passage while a health pack is due always uses the normal shot.
                     If Rand.Next(0, 3) = 0 And Not (useBridge = True And NeedHealthPack = 0) Then
-                        nSector.MakeDoor(nr.EntranceX, nr.EntranceY + yOffset, dir = 0 Or dir = 1, pheight, nr.GetPossibleWeapon(), straightFloor, True)
+                        nSector.MakeDoor(nr.EntranceX, nr.EntranceY + yOffset, dir = GTSector.DRAW_DIRECTION.UP Or dir = GTSector.DRAW_DIRECTION.DOWN, pheight, nr.GetPossibleWeapon(), straightFloor, True)
                     Else
-                        nSector.MakeDoor(nr.EntranceX, nr.EntranceY + yOffset, dir = 0 Or dir = 1, pheight, WEAPON_TYPE.NORMAL_SHOT, straightFloor, True)
+                        nSector.MakeDoor(nr.EntranceX, nr.EntranceY + yOffset, dir = GTSector.DRAW_DIRECTION.UP Or dir = GTSector.DRAW_DIRECTION.DOWN, pheight, WEAPON_TYPE.NORMAL_SHOT, straightFloor, True)
                     End If
 
 
                     room.RoomDoors.Add(New GTRoomPassage(nr.EntranceX, nr.EntranceY, nr, dir, False, useBridge, -1))
                     nr.RoomDoors.Add(New GTRoomPassage(nr.EntranceX, nr.EntranceY, room, OppositeDir(dir), False, useBridge, -1))
 
-                    If (dir = 0 Or dir = 1) Then
+                    If (dir = GTSector.DRAW_DIRECTION.UP Or dir = GTSector.DRAW_DIRECTION.DOWN) Then
                         Dim dt As GTTile = nSector.GetTile(nr.EntranceX, nr.EntranceY + 3)
                         dt.SetTile(nSector.PlatformTile)
                         dt.Tint = GTSprite.GetWeaponTintColor(WEAPON_TYPE.NORMAL_SHOT)
@@ -1008,7 +1007,7 @@ yOffsetEnd:
                         ' The new room is flooded when it hangs below this one and requires the
                         ' swim suit: with lava if the lava suit is also required, with water
                         ' otherwise.
-                        If dir = 1 And nr.ItemsRequired.Contains(ITEM_TYPE.BIG_SWIM_SUIT) And (n <> 2 Or secretSector = True) Then
+                        If dir = GTSector.DRAW_DIRECTION.DOWN And nr.ItemsRequired.Contains(ITEM_TYPE.BIG_SWIM_SUIT) And (n <> 2 Or secretSector = True) Then
                             If nr.ItemsRequired.Contains(ITEM_TYPE.BIG_LAVA_SUIT) = False Then
                                 nr.IsSubmerged = LIQUID_SUBMERGE.WATER
                             ElseIf nr.ItemsRequired.Contains(ITEM_TYPE.BIG_LAVA_SUIT) = True Then
@@ -1097,9 +1096,9 @@ yOffsetEnd:
             failed = False
             ' Both forced sizes must meet the minimums of 19 and 15. The default of -1 gives a
             ' random size of 19 to 32 by 15 to 25.
-            If forceRoomSizeX < 19 Or forceRoomSizeY < 15 Then
-                result.SizeX = Rand.Next(19, 33)
-                result.SizeY = Rand.Next(15, 26)
+            If forceRoomSizeX < MIN_ROOM_SIZE_X Or forceRoomSizeY < MIN_ROOM_SIZE_Y Then
+                result.SizeX = Rand.Next(MIN_ROOM_SIZE_X, 33)
+                result.SizeY = Rand.Next(MIN_ROOM_SIZE_Y, 26)
             Else
                 result.SizeX = forceRoomSizeX
                 result.SizeY = forceRoomSizeY
@@ -1112,14 +1111,14 @@ yOffsetEnd:
                     Else
                         ' The offset keeps the entrance at least 8 tiles from either end. For
                         ' example, SizeX 25 puts the entrance 8 to 16 tiles in from the left edge.
-                        result.X = startX - Rand.Next(8, result.SizeX - 8)
+                        result.X = startX - Rand.Next(DOOR_EDGES_BUFFER, result.SizeX - DOOR_EDGES_BUFFER)
                     End If
                     result.Y = startY
                 Case GTSector.DRAW_DIRECTION.UP
                     If 16 >= result.SizeX Then
                         result.X = startX - (result.SizeX / 2)
                     Else
-                        result.X = startX - Rand.Next(8, result.SizeX - 8)
+                        result.X = startX - Rand.Next(DOOR_EDGES_BUFFER, result.SizeX - DOOR_EDGES_BUFFER)
                     End If
                     result.Y = startY - result.SizeY
                 Case GTSector.DRAW_DIRECTION.LEFT
@@ -1127,21 +1126,21 @@ yOffsetEnd:
                     If 16 >= result.SizeY Then
                         result.Y = startY - (result.SizeY / 2)
                     Else
-                        result.Y = startY - Rand.Next(8, result.SizeY - 8)
+                        result.Y = startY - Rand.Next(DOOR_EDGES_BUFFER, result.SizeY - DOOR_EDGES_BUFFER)
                     End If
                 Case GTSector.DRAW_DIRECTION.RIGHT
                     result.X = startX
                     If 16 >= result.SizeY Then
                         result.Y = startY - (result.SizeY / 2)
                     Else
-                        result.Y = startY - Rand.Next(8, result.SizeY - 8)
+                        result.Y = startY - Rand.Next(DOOR_EDGES_BUFFER, result.SizeY - DOOR_EDGES_BUFFER)
                     End If
             End Select
 
             If forcePortal = True Then
                 ' A forced portal skips the collision search. failCount 50 together with
                 ' forceAllocate sends it straight to the new-sector branch.
-                failCount = 50
+                failCount = MAX_ROOM_ALLOCATE_ATTEMPTS
                 forceAllocate = True
                 Exit Do
             Else
@@ -1154,9 +1153,9 @@ yOffsetEnd:
             End If
 
             failCount = failCount + 1
-        Loop Until failCount >= 50 Or failed = False
+        Loop Until failCount >= MAX_ROOM_ALLOCATE_ATTEMPTS Or failed = False
 
-        If failCount >= 50 Then
+        If failCount >= MAX_ROOM_ALLOCATE_ATTEMPTS Then
             If forceAllocate = False Then
                 Return Nothing
             Else
@@ -1276,7 +1275,7 @@ yOffsetEnd:
 
         ' The start room is fixed at 19 by 15 and snaps from entrance (75, 0). forceAllocate True
         ' means it cannot return Nothing.
-        result.StartingRoom = result.AllocateNewRoom(Nothing, result.AllSectors(0), 75, 0, GTSector.DRAW_DIRECTION.DOWN, True, 19, 15, False)
+        result.StartingRoom = result.AllocateNewRoom(Nothing, result.AllSectors(0), 75, 0, GTSector.DRAW_DIRECTION.DOWN, True, MIN_ROOM_SIZE_X, MIN_ROOM_SIZE_Y, False)
 
 
         If result.StartItem <> ITEM_TYPE.NONE Then
@@ -1292,14 +1291,16 @@ yOffsetEnd:
         Dim item As ITEM_TYPE
         Dim r As Integer
 
-10:     While True
+StartOver:
+        While True
             Dim allRooms As List(Of GTRoom) = result.GetRooms(False)
             If allRooms.Count = 0 Then Exit While
             For Each rm In allRooms
                 If rm.IsSecret = True Then
-16:                 If result.NeedHealthPack = 0 Then
+PickSecretItem:
+                    If result.NeedHealthPack = 0 Then
                         item = ITEM_TYPE.BIG_HEALTH_PACK
-                        result.NeedHealthPack = 2
+                        result.NeedHealthPack = HEALTH_PACK_EVERY_X_ITEMS
                     Else
                         r = Rand.Next(0, result.SecretItemsToPlace.Count)
                         item = result.SecretItemsToPlace(r)
@@ -1313,12 +1314,12 @@ yOffsetEnd:
                     ' If the pick is rejected, a new random pick is made. NeedHealthPack has
                     ' already been raised to 2 at this point, so the retry draws from
                     ' SecretItemsToPlace instead of picking the health pack again.
-                    If result.IsSecretValid(item, rm) = False Then GoTo 16
+                    If result.IsSecretValid(item, rm) = False Then GoTo PickSecretItem
 
                     result.GenerateRoom(rm, 0, item, False, revealMap)
                     ' Start over after each secret room, because generating it changed the set of
                     ' ungenerated rooms.
-                    GoTo 10
+                    GoTo StartOver
                 End If
 
             Next
@@ -1330,10 +1331,11 @@ yOffsetEnd:
                 ' NONE, so only ungated rooms qualify.
                 If result.ReadyForRoom(lastItem, rm) = True Then
                     thisRoom = rm
-                    GoTo 5
+                    GoTo RoomChosen
                 End If
             Next
-5:          result.CanPlaceSecret = False
+RoomChosen:
+            result.CanPlaceSecret = False
             If result.NeedHealthPack = 0 Then
                 result.CanPlaceSecret = True
             Else
