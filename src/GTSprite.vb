@@ -271,7 +271,7 @@ Imports Microsoft.Xna.Framework.Graphics
             Me.State(0) = IMAGE_STATE.STANDING
         End If
 
-        Me.PlayRate = 1
+        Me.PlayRate = DEFAULT_PLAYRATE
         Me.PrepareImage()
     End Sub
 

@@ -6,7 +6,7 @@ Imports Microsoft.Xna.Framework.Input
 
 Public Class GentrieveGame
 
-    Public ItemDropRate As Integer = 3
+    Public ItemDropRate As Integer = NORMAL_DROP_RATE
     Public PlayerStartHealth As Double = 40
     Public HealthPackIncrease As Double = 40
 
@@ -93,7 +93,7 @@ Public Class GentrieveGame
                 End If
                 ' Map scale: 20/3 px per tile across and 16/3 px down. A room at X=30 starts at
                 ' 200 px.
-                SB.Draw(draw, New Rectangle(room.X * 20 / 3, room.Y * 16 / 3, room.SizeX * 20 / 3, room.SizeY * 16 / 3), roomColor)
+                SB.Draw(draw, New Rectangle(room.X * MAP_ZOOM_X, room.Y * MAP_ZOOM_Y, room.SizeX * MAP_ZOOM_X, room.SizeY * MAP_ZOOM_Y), roomColor)
                 For Each roomDoor As GTRoomPassage In room.RoomDoors
                     ' Hidden doors appear on the map only once their tile has been destroyed.
                     If forSector.GetTile(roomDoor.X, roomDoor.Y).WasDestroyed Or Not roomDoor.IsHidden Then
@@ -123,9 +123,9 @@ Public Class GentrieveGame
                         ' Alpha is forced to opaque because the tile tint may carry transparency.
                         doorColor.A = 255
                         If roomDoor.DoorDir = GTSector.DRAW_DIRECTION.DOWN Or roomDoor.DoorDir = GTSector.DRAW_DIRECTION.UP Then
-                            SB.Draw(pixel, New Rectangle((roomDoor.X - 1) * 20 / 3, (roomDoor.Y - 1) * 16 / 3, 20, 11), doorColor)
+                            SB.Draw(pixel, New Rectangle((roomDoor.X - 1) * MAP_ZOOM_X, (roomDoor.Y - 1) * MAP_ZOOM_Y, 20, 11), doorColor)
                         Else
-                            SB.Draw(pixel, New Rectangle((roomDoor.X - 1) * 20 / 3, (roomDoor.Y - 1) * 16 / 3, 13, 16), doorColor)
+                            SB.Draw(pixel, New Rectangle((roomDoor.X - 1) * MAP_ZOOM_X, (roomDoor.Y - 1) * MAP_ZOOM_Y, 13, 16), doorColor)
                         End If
                     End If
 
@@ -133,7 +133,7 @@ Public Class GentrieveGame
 
                 If (room.PortalLabel IsNot Nothing) Then
                     ' The label is 80 by 64 px, which is 12 tiles each way at map scale.
-                    SB.Draw(room.PortalLabel, New Rectangle((room.X + room.SizeX / 2 - 5) * 20 / 3, (room.Y + room.SizeY / 2 - 5) * 16 / 3, 80, 64), Color.White)
+                    SB.Draw(room.PortalLabel, New Rectangle((room.X + room.SizeX / 2 - 5) * MAP_ZOOM_X, (room.Y + room.SizeY / 2 - 5) * MAP_ZOOM_Y, 80, 64), Color.White)
                 End If
             End If
         Next
@@ -148,7 +148,7 @@ Public Class GentrieveGame
             pColor.A = Math.Ceiling(_playerMapFade * 255)
             ' World units are divided by 50 to get tiles. 40/3 and 32/3 are half the marker size,
             ' so the marker is centred: a player at X=1500 is drawn from about 187 px.
-            SB.Draw(pc, New Rectangle(PlayerActor.X * 20 / 3 / 50 - 40 / 3, PlayerActor.Y * 16 / 3 / 50 - 32 / 3, 80 / 3, 64 / 3), pColor)
+            SB.Draw(pc, New Rectangle(PlayerActor.X * MAP_ZOOM_X / TILE_SIZE - 40 / 3, PlayerActor.Y * MAP_ZOOM_Y / TILE_SIZE - 32 / 3, 80 / 3, 64 / 3), pColor)
         End If
 
         ' The portal marker is shown only on the map of the sector that holds it.
@@ -160,7 +160,7 @@ Public Class GentrieveGame
                 _portalMapFade = 0
             End If
             pColor.A = Math.Ceiling(_portalMapFade * 255)
-            SB.Draw(pc, New Rectangle(LoadedWorld.TeleportX * 20 / 3 / 50 - 40 / 3, LoadedWorld.TeleportY * 16 / 3 / 50 - 32 / 3, 80 / 3, 64 / 3), pColor)
+            SB.Draw(pc, New Rectangle(LoadedWorld.TeleportX * MAP_ZOOM_X / TILE_SIZE - 40 / 3, LoadedWorld.TeleportY * MAP_ZOOM_Y / TILE_SIZE - 32 / 3, 80 / 3, 64 / 3), pColor)
         End If
     End Sub
 
@@ -222,10 +222,10 @@ Public Class GentrieveGame
     End Sub
 
     Public Sub ManageEndGame()
-        ' EndGameTimer counts rendered frames at 60 per second. Shaking runs below 2340*3 = 7020
-        ' frames (1:57.00 on the label) and random explosions below 1300*3 = 3900 frames
-        ' (1:05.00).
-        If EndGameTimer < 2340 * 3 And EndGameTimer >= 0 Then
+        ' EndGameTimer counts rendered frames at 60 per second. Shaking runs below
+        ' ENDGAME_START_SHAKE = 7020 frames (1:57.00 on the label) and random explosions below
+        ' ENDGAME_START_EXPLOSIONS = 3900 frames (1:05.00).
+        If EndGameTimer < ENDGAME_START_SHAKE And EndGameTimer >= 0 Then
             If LoadedWorld.RumbleSound Is Nothing Then
                 LoadedWorld.RumbleSound = GTEffects.GetCue("rumble")
                 PlayCuedSound(LoadedWorld.RumbleSound, PlayerActor.X, PlayerActor.Y, 1, 0.5)
@@ -233,15 +233,15 @@ Public Class GentrieveGame
             ' On average a new shake offset is picked every 12 frames. Rand.Next(-12, 12) yields
             ' -12..11. The offset is added after UpdateCamera has placed the camera this frame, so
             ' it does not build up across frames.
-            If Rand.Next(0, 12) = 0 Then
+            If Rand.Next(0, ENDGAME_SHAKE_CHANCE) = 0 Then
                 EndGameCOX = Rand.Next(-12, 12)
                 EndGameCOY = Rand.Next(-12, 12)
             End If
             CanvasOffsetX = CanvasOffsetX + EndGameCOX
             CanvasOffsetY = CanvasOffsetY + EndGameCOY
         End If
-        If EndGameTimer < 1300 * 3 And EndGameTimer >= 0 Then
-            If Rand.Next(0, 90) = 0 Then
+        If EndGameTimer < ENDGAME_START_EXPLOSIONS And EndGameTimer >= 0 Then
+            If Rand.Next(0, ENDGAME_EXPLOSION_CHANCE) = 0 Then
                 Dim ts, [is] As Integer
                 ' This needs at least one non-solid tile in the current room, or the loop keeps
                 ' drawing.
@@ -251,8 +251,8 @@ Public Class GentrieveGame
                 Loop Until LoadedSector.GetTile(ts, [is]).Type <> TILE_TYPE.SOLID
                 ' Tile indices are turned into world units at the tile centre: tiles are 50 wide,
                 ' so tile 4 maps to 225.
-                PlaySound("lowquickboom", (ts * 50) + 25, ([is] * 50) + 25, 0.975, 0.5)
-                GTProjectile.CauseExplosion((ts * 50) + 25, ([is] * 50) + 25, 4, 1, WEAPON_TYPE.BOUNCY_ELECTRIC_SHOT, 0, 0, SHOT_TARGET.EVERYONE)
+                PlaySound("lowquickboom", (ts * TILE_SIZE) + 25, ([is] * TILE_SIZE) + 25, 0.975, 0.5)
+                GTProjectile.CauseExplosion((ts * TILE_SIZE) + 25, ([is] * TILE_SIZE) + 25, 4, 1, WEAPON_TYPE.BOUNCY_ELECTRIC_SHOT, 0, 0, SHOT_TARGET.EVERYONE)
             End If
         End If
         ' The timer is decremented before it is tested, so it passes -1 exactly once and the death
@@ -262,14 +262,14 @@ Public Class GentrieveGame
         If EndGameTimer >= 0 Then
             SectorLabel.ForeColor = System.Drawing.Color.Coral
             Dim min As Integer = Math.Floor(EndGameTimer / 3600)
-            Dim sec As Integer = Math.Floor(EndGameTimer / 60) Mod 60
+            Dim sec As Integer = Math.Floor(EndGameTimer / FRAME_RATE) Mod 60
             ' The part after the dot counts frames (0 to 59), not hundredths. For 7020 this gives
             ' min 1, sec 57, msec 0.
-            Dim msec As Integer = EndGameTimer Mod 60
+            Dim msec As Integer = EndGameTimer Mod FRAME_RATE
 
             SectorLabel.Text = "Sector " & CStr(LoadedWorld.AllSectors.IndexOf(LoadedSector)) & ", Destruction in " + min.ToString("0") + ":" + sec.ToString("00") + "." + msec.ToString("00") + ", get to the portal!"
         ElseIf EndGameTimer = -1 Then
-            PlaySound("bigdeath", PlayerActor.X, PlayerActor.Y, 0.95, 0.5)
+            PlaySound("bigdeath", PlayerActor.X, PlayerActor.Y, SOUND_VOLUME, 0.5)
             If LoadedWorld.RumbleSound IsNot Nothing Then
                 LoadedWorld.RumbleSound.Stop(AudioStopOptions.AsAuthored)
                 LoadedWorld.RumbleSound = Nothing
@@ -302,7 +302,7 @@ Public Class GentrieveGame
         ' KeyPressed is 0 when the key is up, 1 on the first rendered frame it is down, and 2
         ' after that, so "= 1" means pressed this frame. It only advances at the end of Render,
         ' which is skipped while paused.
-        If KeyPressed(Globals.CustomKey(15)) = 1 Then
+        If KeyPressed(Globals.CustomKey(CUSTOM_KEY.TOGGLE_MAP)) = KEY_PRESSED Then
             MapButton_Click(Nothing, Nothing)
         End If
 
@@ -311,11 +311,11 @@ Public Class GentrieveGame
             Globals.GraphicSprites.Begin(SpriteBlendMode.AlphaBlend)
 
             DrawMap(Globals.GraphicSprites, Me.LoadedWorld.AllSectors(MapSector))
-            If KeyPressed(CustomKey(1)) = 1 Then
+            If KeyPressed(CustomKey(CUSTOM_KEY.MOVE_LEFT)) = KEY_PRESSED Then
                 ' VB Mod keeps the sign, so stepping back from sector 0 gives -1. The check below
                 ' wraps that to the last sector.
                 MapSector = (MapSector - 1) Mod LoadedWorld.AllSectors.Count
-            ElseIf KeyPressed(CustomKey(2)) = 1 Then
+            ElseIf KeyPressed(CustomKey(CUSTOM_KEY.MOVE_RIGHT)) = KEY_PRESSED Then
                 MapSector = (MapSector + 1) Mod LoadedWorld.AllSectors.Count
             End If
             If MapSector < 0 Then
@@ -364,7 +364,7 @@ Public Class GentrieveGame
             If LoadedWorld.TeleportSectorIndex = LoadedWorld.AllSectors.IndexOf(LoadedSector) Then
                 If LoadedWorld.TeleportSprite Is Nothing Then
                     LoadedWorld.TeleportSprite = New GTSprite("tile_portal", IMAGE_TYPE.SIMPLE, True)
-                    LoadedWorld.TeleportSprite.UpdateSize(50, 50)
+                    LoadedWorld.TeleportSprite.UpdateSize(TILE_SIZE, TILE_SIZE)
                     LoadedWorld.TeleportSprite.Tint = Color.HotPink
                     LoadedWorld.TeleportSprite.PlayRate = 5
                 End If
@@ -435,7 +435,7 @@ Public Class GentrieveGame
                 KeyPressed(i) = 0
             Else
                 If KeyPressed(i) > 0 Then
-                    KeyPressed(i) = 2
+                    KeyPressed(i) = KEY_HELD
                 End If
             End If
         Next
@@ -450,8 +450,8 @@ Public Class GentrieveGame
         LoadedWorld = Nothing
         LoadedSector = Nothing
         ShieldStatus.Visible = False
-        MouseAction(0) = Nothing
-        MouseAction(1) = Nothing
+        MouseAction(PRIMARY_ACTION) = Nothing
+        MouseAction(SECONDARY_ACTION) = Nothing
         PrimaryAction.Text = "Nothing"
         SecondaryAction.Text = "Nothing"
         PrimaryAmmo.Text = "Ammo: N/A"
@@ -508,7 +508,7 @@ Public Class GentrieveGame
         ' Enemies respawn when the room was left more than 60*30 = 1800 frames (30 s) ago, or was
         ' never visited (LastVisit 0). The starting room and former boss rooms never respawn
         ' enemies.
-        If (GameTicks - newRoom.LastVisit > 60 * 30 Or newRoom.LastVisit = 0) Then
+        If (GameTicks - newRoom.LastVisit > ROOM_ENEMY_TIMEOUT Or newRoom.LastVisit = 0) Then
             If Not newRoom Is LoadedWorld.StartingRoom And Not newRoom.WasBossRoom Then
                 For Each actor In forSector.AllActors
                     If Not actor Is PlayerActor Then
@@ -549,21 +549,20 @@ Public Class GentrieveGame
                 ' Only the first matching edge is corrected. The margins are 0.5 tiles on the
                 ' right, 2 on the top, 1.5 on the bottom and 1.5 on the left. For a room at X=10
                 ' with SizeX=20, X is capped at 1475.
-                If PlayerActor.X > ((newRoom.X + newRoom.SizeX) - 0.5) * 50 Then
-                    PlayerActor.X = ((newRoom.X + newRoom.SizeX) - 0.5) * 50
-                ElseIf PlayerActor.Y < (newRoom.Y + 2) * 50 Then
-                    PlayerActor.Y = (newRoom.Y + 2) * 50
-                ElseIf PlayerActor.Y > ((newRoom.Y + newRoom.SizeY) - 1.5) * 50 Then
-                    PlayerActor.Y = ((newRoom.Y + newRoom.SizeY) - 1.5) * 50
-                ElseIf PlayerActor.X < (newRoom.X + 1.5) * 50 Then
-                    PlayerActor.X = (newRoom.X + 1.5) * 50
+                If PlayerActor.X > ((newRoom.X + newRoom.SizeX) - 0.5) * TILE_SIZE Then
+                    PlayerActor.X = ((newRoom.X + newRoom.SizeX) - 0.5) * TILE_SIZE
+                ElseIf PlayerActor.Y < (newRoom.Y + 2) * TILE_SIZE Then
+                    PlayerActor.Y = (newRoom.Y + 2) * TILE_SIZE
+                ElseIf PlayerActor.Y > ((newRoom.Y + newRoom.SizeY) - 1.5) * TILE_SIZE Then
+                    PlayerActor.Y = ((newRoom.Y + newRoom.SizeY) - 1.5) * TILE_SIZE
+                ElseIf PlayerActor.X < (newRoom.X + 1.5) * TILE_SIZE Then
+                    PlayerActor.X = (newRoom.X + 1.5) * TILE_SIZE
                 End If
             End If
             For Each dr As GTRoomPassage In newRoom.RoomDoors
                 dr.LockDoor()
             Next
-            ' Rand.Next(0, 1) always returns 0.
-            Globals.PlayMusic(Rand.Next(0, 1), True)
+            Globals.PlayMusic(Rand.Next(0, ACTION_SONG_COUNT), True)
         Else
             ' Sector music changes only when a different sector is entered, and never during the
             ' escape countdown.
@@ -600,17 +599,17 @@ Public Class GentrieveGame
         ' If no room contains the player, the camera stays unclamped.
         If LoadedSector.CurrentRoom Is Nothing Then Exit Sub
 
-        If CanvasOffsetX < LoadedSector.CurrentRoom.X * 50 Then
-            CanvasOffsetX = LoadedSector.CurrentRoom.X * 50
+        If CanvasOffsetX < LoadedSector.CurrentRoom.X * TILE_SIZE Then
+            CanvasOffsetX = LoadedSector.CurrentRoom.X * TILE_SIZE
         End If
-        If CanvasOffsetY < LoadedSector.CurrentRoom.Y * 50 Then
-            CanvasOffsetY = LoadedSector.CurrentRoom.Y * 50
+        If CanvasOffsetY < LoadedSector.CurrentRoom.Y * TILE_SIZE Then
+            CanvasOffsetY = LoadedSector.CurrentRoom.Y * TILE_SIZE
         End If
-        If CanvasOffsetX + 1000 > (LoadedSector.CurrentRoom.X + LoadedSector.CurrentRoom.SizeX + 1) * 50 Then
-            CanvasOffsetX = ((LoadedSector.CurrentRoom.X + LoadedSector.CurrentRoom.SizeX + 1) * 50) - 1000
+        If CanvasOffsetX + CANVAS_TARGET_WIDTH > (LoadedSector.CurrentRoom.X + LoadedSector.CurrentRoom.SizeX + 1) * TILE_SIZE Then
+            CanvasOffsetX = ((LoadedSector.CurrentRoom.X + LoadedSector.CurrentRoom.SizeX + 1) * TILE_SIZE) - CANVAS_TARGET_WIDTH
         End If
-        If CanvasOffsetY + 800 > (LoadedSector.CurrentRoom.Y + LoadedSector.CurrentRoom.SizeY + 1) * 50 Then
-            CanvasOffsetY = ((LoadedSector.CurrentRoom.Y + LoadedSector.CurrentRoom.SizeY + 1) * 50) - 800
+        If CanvasOffsetY + CANVAS_TARGET_HEIGHT > (LoadedSector.CurrentRoom.Y + LoadedSector.CurrentRoom.SizeY + 1) * TILE_SIZE Then
+            CanvasOffsetY = ((LoadedSector.CurrentRoom.Y + LoadedSector.CurrentRoom.SizeY + 1) * TILE_SIZE) - CANVAS_TARGET_HEIGHT
         End If
     End Sub
 
@@ -640,7 +639,7 @@ Public Class GentrieveGame
         WindowState = FormWindowState.Maximized
         UpdateInfoPanel(PlayerActor)
         If displayStory Then
-            GTMessage.ShowMessage("A robotic alien race has stolen a critical generator from our homeworld. A portal has been opened to a quiet area near the last known location of the generator. We have sent in an advanced military humanoid robot to retrieve this device. Safely guide the robot and return our generator!")
+            GTMessage.ShowMessage(GAME_STORY)
         End If
 
         ' This loop is the game loop and runs until GamePlaying is cleared. DoEvents lets input
@@ -688,18 +687,18 @@ Public Class GentrieveGame
 
     Public Sub UpdateWeaponInfo()
         Dim spriteColor As Color
-        If MouseAction(0) IsNot Nothing Then
-            PrimaryAction.Text = GTAbility.GetName(MouseAction(0).Type)
-            spriteColor = GTSprite.GetWeaponTintColor(MouseAction(0).ProvidesWeapon)
+        If MouseAction(PRIMARY_ACTION) IsNot Nothing Then
+            PrimaryAction.Text = GTAbility.GetName(MouseAction(PRIMARY_ACTION).Type)
+            spriteColor = GTSprite.GetWeaponTintColor(MouseAction(PRIMARY_ACTION).ProvidesWeapon)
             ' The alpha is dropped because WinForms back colours are shown opaque.
             PWColor.BackColor = System.Drawing.Color.FromArgb(spriteColor.R, spriteColor.G, spriteColor.B)
         Else
             PrimaryAction.Text = "Nothing"
             PWColor.BackColor = BackColor
         End If
-        If MouseAction(1) IsNot Nothing Then
-            SecondaryAction.Text = GTAbility.GetName(MouseAction(1).Type)
-            spriteColor = GTSprite.GetWeaponTintColor(MouseAction(1).ProvidesWeapon)
+        If MouseAction(SECONDARY_ACTION) IsNot Nothing Then
+            SecondaryAction.Text = GTAbility.GetName(MouseAction(SECONDARY_ACTION).Type)
+            spriteColor = GTSprite.GetWeaponTintColor(MouseAction(SECONDARY_ACTION).ProvidesWeapon)
             SWColor.BackColor = System.Drawing.Color.FromArgb(spriteColor.R, spriteColor.G, spriteColor.B)
         Else
             SecondaryAction.Text = "Nothing"
@@ -708,10 +707,10 @@ Public Class GentrieveGame
     End Sub
 
     Public Sub UpdateShields(ByRef actor As GTActor)
-        ' Shields below 11/4 = 2.75 read as 0%. Otherwise the percentage is measured against 9.25:
-        ' 2.75 shows 30% and 9.25 shows 100%.
-        If actor.ShieldHealth >= (1 / 4) * 11 Then
-            ShieldStatus.Text = "Shields: " + Math.Round(100 * actor.ShieldHealth / 9.25).ToString + "%"
+        ' Shields below SHIELD_THRESHOLD = 2.75 read as 0%. Otherwise the percentage is measured
+        ' against MAX_SHIELDS = 9.25: 2.75 shows 30% and 9.25 shows 100%.
+        If actor.ShieldHealth >= SHIELD_THRESHOLD Then
+            ShieldStatus.Text = "Shields: " + Math.Round(100 * actor.ShieldHealth / MAX_SHIELDS).ToString + "%"
             ShieldStatus.ForeColor = System.Drawing.Color.DodgerBlue
         Else
             ShieldStatus.Text = "Shields: 0%"
@@ -737,19 +736,19 @@ Public Class GentrieveGame
 
 
     Public Sub UpdateAmmo(ByRef actor As GTActor)
-        If MouseAction(0) IsNot Nothing Then
+        If MouseAction(PRIMARY_ACTION) IsNot Nothing Then
             ' A negative Count means unlimited ammo. An empty slot leaves its label unchanged.
-            If MouseAction(0).Count < 0 Then
+            If MouseAction(PRIMARY_ACTION).Count < 0 Then
                 PrimaryAmmo.Text = "Ammo: Infinite"
             Else
-                PrimaryAmmo.Text = "Ammo: " + MouseAction(0).Count.ToString + " / " + MouseAction(0).MaxCount.ToString
+                PrimaryAmmo.Text = "Ammo: " + MouseAction(PRIMARY_ACTION).Count.ToString + " / " + MouseAction(PRIMARY_ACTION).MaxCount.ToString
             End If
         End If
-        If MouseAction(1) IsNot Nothing Then
-            If MouseAction(1).Count < 0 Then
+        If MouseAction(SECONDARY_ACTION) IsNot Nothing Then
+            If MouseAction(SECONDARY_ACTION).Count < 0 Then
                 SecondaryAmmo.Text = "Ammo: Infinite"
             Else
-                SecondaryAmmo.Text = "Ammo: " + MouseAction(1).Count.ToString + " / " + MouseAction(1).MaxCount.ToString
+                SecondaryAmmo.Text = "Ammo: " + MouseAction(SECONDARY_ACTION).Count.ToString + " / " + MouseAction(SECONDARY_ACTION).MaxCount.ToString
             End If
         End If
     End Sub
@@ -758,12 +757,12 @@ Public Class GentrieveGame
         PlayerActor.RemoveFrom(LoadedSector)
         ' GameTime counts frames at 60 per second.
         Dim min As Integer = Math.Floor(PlayerActor.GameTime / 3600)
-        Dim sec As Integer = Math.Floor(PlayerActor.GameTime / 60) Mod 60
+        Dim sec As Integer = Math.Floor(PlayerActor.GameTime / FRAME_RATE) Mod 60
         Dim diffSet As String = "Normal"
         ' The difficulty name is read back from ItemDropRate: 4 is Hard, 2 is Easy, and anything
         ' else is Normal.
-        If Me.ItemDropRate = 4 Then diffSet = "Hard"
-        If Me.ItemDropRate = 2 Then diffSet = "Easy"
+        If Me.ItemDropRate = HARD_DROP_RATE Then diffSet = "Hard"
+        If Me.ItemDropRate = EASY_DROP_RATE Then diffSet = "Easy"
         GTMessage.ShowMessage("You have successfully retrieved the generator! You played for " + min.ToString("0") + " minutes and " + sec.ToString("0") + " seconds. You collected " + PlayerActor.ItemsCollected.ToString("0") + " out of " + LoadedWorld.TotalItems.ToString("0") + " items (" + Math.Round(((100 * PlayerActor.ItemsCollected) / LoadedWorld.TotalItems)).ToString + "%). This world had " + LoadedWorld.TotalRooms.ToString + " rooms, played on " + diffSet + " difficulty. You died " + PlayerActor.DiedCount.ToString("0") + " time(s).")
     End Sub
 
@@ -817,7 +816,7 @@ Public Class GentrieveGame
         KeyDown(e.KeyCode) = True
         ' The key is set to 1 only from 0, so auto-repeat KeyDown events do not restart a press
         ' that is already held.
-        If KeyPressed(e.KeyCode) = 0 Then KeyPressed(e.KeyCode) = 1
+        If KeyPressed(e.KeyCode) = 0 Then KeyPressed(e.KeyCode) = KEY_PRESSED
     End Sub
 
     Public Sub GentrieveGame_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
@@ -827,22 +826,22 @@ Public Class GentrieveGame
     Private Sub GentrieveGame_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles MyBase.MouseDown
         Select Case e.Button
             Case Windows.Forms.MouseButtons.Left
-                MouseDown(0) = True
+                MouseDown(MOUSE_LEFT) = True
             Case Windows.Forms.MouseButtons.Right
-                MouseDown(1) = True
+                MouseDown(MOUSE_RIGHT) = True
         End Select
     End Sub
 
     Private Sub GentrieveGame_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseUp
         Select Case e.Button
             Case Windows.Forms.MouseButtons.Left
-                MouseDown(0) = False
+                MouseDown(MOUSE_LEFT) = False
             Case Windows.Forms.MouseButtons.Right
-                MouseDown(1) = False
+                MouseDown(MOUSE_RIGHT) = False
         End Select
     End Sub
 
-    Public Sub SetAction(ByRef act As GTActor, Optional ByVal assignToSlot As Integer = 0)
+    Public Sub SetAction(ByRef act As GTActor, Optional ByVal assignToSlot As Integer = PRIMARY_ACTION)
         ' With no weapons there is nothing to assign. With no selection, the first weapon is used.
         ' The match is by display name.
         If WeaponList.Items.Count = 0 Then Exit Sub
@@ -881,24 +880,25 @@ Public Class GentrieveGame
         ' weapon.
         WeaponList.SelectedIndex = WeaponList.IndexFromPoint(e.X, e.Y)
         If e.Button = Windows.Forms.MouseButtons.Left Then
-            SetAction(PlayerActor, 0)
+            SetAction(PlayerActor, PRIMARY_ACTION)
         ElseIf e.Button = Windows.Forms.MouseButtons.Right Then
-            SetAction(PlayerActor, 1)
+            SetAction(PlayerActor, SECONDARY_ACTION)
         End If
     End Sub
 
     Public Sub HandleWeaponSwitching()
-        ' The list selection is re-synced to the primary weapon first. Wheel-down or key 5 moves
-        ' forward, wheel-up or key 4 moves back, both wrapping. Only the primary slot changes.
+        ' The list selection is re-synced to the primary weapon first. Wheel-down or the WEAPON_DOWN
+        ' key moves forward, wheel-up or the WEAPON_UP key moves back, both wrapping. Only the
+        ' primary slot changes.
         WeaponList.SelectedItem = PrimaryAction.Text
-        If XNAMouse.ScrollWheelValue < XNAMouseOld.ScrollWheelValue Or KeyPressed(CustomKey(5)) = 1 Then
+        If XNAMouse.ScrollWheelValue < XNAMouseOld.ScrollWheelValue Or KeyPressed(CustomKey(CUSTOM_KEY.WEAPON_DOWN)) = KEY_PRESSED Then
             If WeaponList.SelectedIndex >= WeaponList.Items.Count - 1 Then
                 WeaponList.SelectedIndex = 0
             Else
                 WeaponList.SelectedIndex += 1
             End If
             SetAction(PlayerActor)
-        ElseIf XNAMouse.ScrollWheelValue > XNAMouseOld.ScrollWheelValue Or KeyPressed(CustomKey(4)) = 1 Then
+        ElseIf XNAMouse.ScrollWheelValue > XNAMouseOld.ScrollWheelValue Or KeyPressed(CustomKey(CUSTOM_KEY.WEAPON_UP)) = KEY_PRESSED Then
             If WeaponList.SelectedIndex <= 0 Then
                 WeaponList.SelectedIndex = WeaponList.Items.Count - 1
             Else

@@ -178,15 +178,15 @@ Public Class NewGame
         Select Case GameDifficulty.SelectedItem
             Case "Easy"
                 GentrieveGame.PlayerStartHealth = 60
-                GentrieveGame.ItemDropRate = 2
+                GentrieveGame.ItemDropRate = EASY_DROP_RATE
                 GentrieveGame.HealthPackIncrease = 45
             Case "Normal"
                 GentrieveGame.PlayerStartHealth = 50
-                GentrieveGame.ItemDropRate = 3
+                GentrieveGame.ItemDropRate = NORMAL_DROP_RATE
                 GentrieveGame.HealthPackIncrease = 40
             Case "Hard"
                 GentrieveGame.PlayerStartHealth = 40
-                GentrieveGame.ItemDropRate = 4
+                GentrieveGame.ItemDropRate = HARD_DROP_RATE
                 GentrieveGame.HealthPackIncrease = 35
         End Select
     End Sub
