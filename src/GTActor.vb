@@ -171,7 +171,7 @@ Public Class GTActor
     Public Shared Function GenerateRock(ByRef forSector As GTSector, ByVal MaxPower As Integer)
         ' maxSize is 68, so size ranges from 35 to 67. Power scales with size: MaxPower 10 and
         ' size 51 gives 4 × 7.5 = 30.
-        Dim maxSize As Integer = Math.Floor(50 * 1.36)
+        Dim maxSize As Integer = Math.Floor(TILE_SIZE * 1.36)
         Dim res As GTActor
         Dim size As Integer = Rand.Next(35, maxSize)
         Select Case Rand.Next(0, 2)

@@ -247,7 +247,7 @@ Public Class GTTile
         ' This happens here, so it only happens for tiles that get rendered.
         If TemporaryDestroyCnt = 0 And Fade = 0 Then If GentrieveGame.LoadedSector.DestroyedTiles.Contains(Me) Then GentrieveGame.LoadedSector.DestroyedTiles.Remove(Me)
         ' Fade 0.65 gives an alpha of about 89. Sector-changing liquid uses 0.5, about 127.
-        If Type = TILE_TYPE.LIQUID Then Fade = 0.65 : If Flags = TILE_FLAG.SECTOR_CHANGING Then Fade -= 0.15 'show sector change tiles "differently" lol
+        If Type = TILE_TYPE.LIQUID Then Fade = LIQUID_FADE_AMOUNT : If Flags = TILE_FLAG.SECTOR_CHANGING Then Fade -= 0.15 'show sector change tiles "differently" lol
         ' A fully opened air tile borrows the image of liquid above, left or right, so an opened
         ' door inside water looks filled. Exact equality works because the fade clamp sets Fade to
         ' exactly 1.
