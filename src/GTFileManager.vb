@@ -173,9 +173,9 @@ Public Class GTFileManager
 
         While parser.EndOfStream = False
             Dim line As String = parser.ReadLine
-            Dim sectorHash() As String = line.Split(New Char() {","c})
-            Dim sectorIndex As Integer = Val(sectorHash(0))
-            Dim roomIndex As Integer = Val(sectorHash(1))
+            Dim indexPair() As String = line.Split(New Char() {","c})
+            Dim sectorIndex As Integer = Val(indexPair(0))
+            Dim roomIndex As Integer = Val(indexPair(1))
 
             newWorld.AllSectors(sectorIndex).AllRooms(roomIndex).Explored = EXPLORED_TYPE.EXPLORED
         End While

@@ -136,7 +136,7 @@ Public Class GTSector
         ' sets it to 7 and overrides those.
         If room.ItemsRequired.Contains(ITEM_TYPE.BIG_DOUBLE_JUMP) Or room.IsSubmerged <> LIQUID_SUBMERGE.NONE Or room.ItemsRequired.Contains(ITEM_TYPE.BIG_WEAP_GRAPPLING_HOOK) Then thickness *= 2
         If room.ItemsRequired.Contains(ITEM_TYPE.BIG_MEGA_JUMP) Then thickness = 7
-        Dim ogWidth As Integer
+        Dim curX As Integer
         If nonPlatformTile IsNot Nothing Then
             ' Inclusive bounds: this covers Width + 1 by Height + 1 tiles.
             For Each tile In GetTiles(LeftX, BottomY - Height, LeftX + Width, BottomY)
@@ -147,7 +147,7 @@ Public Class GTSector
         ' Rows are thickness tiles apart, going up from BottomY. With Height 10 and thickness 3,
         ' rows sit at BottomY, -3, -6 and -9.
         For Y = BottomY To BottomY - Height Step -thickness
-            ogWidth = LeftX
+            curX = LeftX
             Dim RightEdge As Integer ' The highest the right edge can possibly get
             If forceSameEdges = False Then
                 ' Rows alternate a starting gap of 0 or 1. Each row's right limit is shortened by
@@ -176,25 +176,25 @@ Public Class GTSector
                 If ThisEdge > thickness Then ThisEdge = thickness
                 ' Only gaps of 3 or more get filler, and only on rows other than the bottom and
                 ' the top band. Spikes fill the gap minus one tile on each side.
-                If ThisEdge >= 3 And Y >= ((BottomY - Height) + thickness) And Y <> BottomY And ogWidth > LeftX And ogWidth < (LeftX + Width - ThisEdge) Then
+                If ThisEdge >= 3 And Y >= ((BottomY - Height) + thickness) And Y <> BottomY And curX > LeftX And curX < (LeftX + Width - ThisEdge) Then
                     If mixSpikes Then
                         ' Spiked
-                        MakeLine(SpikedTile, ogWidth + 1, Y, ThisEdge - 2, DRAW_DIRECTION.RIGHT)
+                        MakeLine(SpikedTile, curX + 1, Y, ThisEdge - 2, DRAW_DIRECTION.RIGHT)
                     Else
                         If useVerticals Then
                             ' Verticals
-                            MakeLine(PlatformTile, ogWidth + 1, Y, thickness, DRAW_DIRECTION.UP)
+                            MakeLine(PlatformTile, curX + 1, Y, thickness, DRAW_DIRECTION.UP)
                         End If
                     End If
                 End If
-                ogWidth += ThisEdge
+                curX += ThisEdge
                 ' A platform that would pass RightEdge is trimmed. If nothing is left, a single
                 ' tile is placed at RightEdge - 1, which ends the loop.
-                If ogWidth + platformSize >= RightEdge Then platformSize = RightEdge - ogWidth : If platformSize <= 0 Then platformSize = 1 : ogWidth = RightEdge - 1
-                MakeLine(useTile, ogWidth, Y, platformSize, DRAW_DIRECTION.RIGHT, skipSolid:=True, donotreplace:=donotreplace, grassTile:=SectorGrassTile, grass2Tile:=SectorGrass2Tile)
-                ogWidth += platformSize
+                If curX + platformSize >= RightEdge Then platformSize = RightEdge - curX : If platformSize <= 0 Then platformSize = 1 : curX = RightEdge - 1
+                MakeLine(useTile, curX, Y, platformSize, DRAW_DIRECTION.RIGHT, skipSolid:=True, donotreplace:=donotreplace, grassTile:=SectorGrassTile, grass2Tile:=SectorGrass2Tile)
+                curX += platformSize
                 ThisEdge = Rand.Next(1, highestPlatformValue + 1)
-            Loop While ogWidth < RightEdge
+            Loop While curX < RightEdge
         Next
         ' DoNotReplace is applied to the whole block only after all platforms are drawn.
         If Not nonPlatformTile Is Nothing Then

@@ -310,7 +310,7 @@ Imports Microsoft.Xna.Framework.Audio
     ''' protected tiles. It always uses non-boss enemies.
     ''' </summary>
     Private Sub GenerateTransistionRoom(ByRef sector As GTSector, ByRef room As GTRoom)
-        Dim absTile As WEAPON_TYPE
+        Dim doorWeapon As WEAPON_TYPE
         Dim t As GTTile
         For Each tl In sector.GetTiles(room.X + 5, room.Y + 4, room.X + room.SizeX - 4, room.Y + 4)
             tl.DoNotReplace = False
@@ -330,14 +330,14 @@ Imports Microsoft.Xna.Framework.Audio
         sector.MakePlatforms(sector.PlatformTile, room, room.X + 3, room.Y + room.SizeY - 3, 2, room.SizeY - 8, False, False, Nothing, False, False)
         sector.MakePlatforms(sector.PlatformTile, room, room.X + room.SizeX - 4, room.Y + room.SizeY - 3, 2, room.SizeY - 8, False, False, Nothing, False, False)
 
-        absTile = GTAbility.GetWeaponFromItem(room.TransitionRoomItem, True)
+        doorWeapon = GTAbility.GetWeaponFromItem(room.TransitionRoomItem, True)
         ' Any weapon item except dash gets a central wall with a vertical door that only that
         ' weapon opens.
-        If absTile <> WEAPON_TYPE.NONE And absTile <> WEAPON_TYPE.DASH Then
+        If doorWeapon <> WEAPON_TYPE.NONE And doorWeapon <> WEAPON_TYPE.DASH Then
 
             sector.MakeRectangle(sector.PlatformTile, CInt(room.X + room.SizeX / 2 - 2), room.Y + 5, 4, room.SizeY - 15, True, False)
 
-            sector.MakeLine(New GTTile(TILE_TEMPLATE.VERTICAL_DOOR, absTile), CInt(room.X + room.SizeX / 2), room.Y + room.SizeY - 9, 5, GTSector.DRAW_DIRECTION.DOWN, True, False, False, Nothing, Nothing, False)
+            sector.MakeLine(New GTTile(TILE_TEMPLATE.VERTICAL_DOOR, doorWeapon), CInt(room.X + room.SizeX / 2), room.Y + room.SizeY - 9, 5, GTSector.DRAW_DIRECTION.DOWN, True, False, False, Nothing, Nothing, False)
         Else
             Select Case room.TransitionRoomItem
                 Case ITEM_TYPE.BIG_DOUBLE_JUMP
@@ -435,14 +435,14 @@ tryAgain:
             End If
         End If
 
-        Dim ns As GTTile
+        Dim secondaryLiquid As GTTile
         ' Secondary liquid becomes lava once difficulty passes half the items. For example, with 8
         ' items the limit is 4, so index 5 gives lava. A submerged room uses its own liquid
         ' instead.
         If room.ItemsRequired.Contains(ITEM_TYPE.BIG_LAVA_SUIT) Or RoomMaxItemIndex(room) > Math.Ceiling(ListOfItemsUsed.Count / 2) Then
-            ns = New GTTile(TILE_TEMPLATE.LAVA, WEAPON_TYPE.NONE)
+            secondaryLiquid = New GTTile(TILE_TEMPLATE.LAVA, WEAPON_TYPE.NONE)
         Else
-            ns = New GTTile(TILE_TEMPLATE.LIQUID, WEAPON_TYPE.NONE)
+            secondaryLiquid = New GTTile(TILE_TEMPLATE.LIQUID, WEAPON_TYPE.NONE)
         End If
 
         Select Case room.IsSubmerged
@@ -450,10 +450,10 @@ tryAgain:
                 PlayZ = New GTTile(TILE_TEMPLATE.AIR, WEAPON_TYPE.NONE)
             Case LIQUID_SUBMERGE.LAVA
                 PlayZ = New GTTile(TILE_TEMPLATE.LAVA, WEAPON_TYPE.NONE)
-                ns = PlayZ
+                secondaryLiquid = PlayZ
             Case LIQUID_SUBMERGE.WATER
                 PlayZ = New GTTile(TILE_TEMPLATE.LIQUID, WEAPON_TYPE.NONE)
-                ns = PlayZ
+                secondaryLiquid = PlayZ
         End Select
 
         If PlayZ.Type <> TILE_TYPE.AIR Then
@@ -583,13 +583,13 @@ tryAgain:
                 sector.MakePlatforms(sector.PlatformTile, room, room.X + room.SizeX - 4, room.Y + room.SizeY - 3, 2, room.SizeY - 7, False, False, Nothing, False, False)
                 sector.MakePlatforms(sector.PlatformTile, room, room.X + 6, room.Y + 5, room.SizeX - 11, 1, False, False, Nothing, False, False)
 
-                Dim csector As GTTile
-                If ns.Flags = TILE_FLAG.DAMAGING Then
-                    csector = sector.SpikedTile
+                Dim poolFloor As GTTile
+                If secondaryLiquid.Flags = TILE_FLAG.DAMAGING Then
+                    poolFloor = sector.SpikedTile
                 Else
-                    csector = sector.BasicFloor
+                    poolFloor = sector.BasicFloor
                 End If
-                sector.MakePool(sector.BasicFloor, csector, ns, room.X + 5, room.Y + 7, room.SizeX - 10, room.SizeY - 11, room.SizeY - 12, True, Rand.Next(0, 2) = 0)
+                sector.MakePool(sector.BasicFloor, poolFloor, secondaryLiquid, room.X + 5, room.Y + 7, room.SizeX - 10, room.SizeY - 11, room.SizeY - 12, True, Rand.Next(0, 2) = 0)
 
             Case ROOM_TYPE.FULL_PLATFORMS
                 sector.MakePlatforms(sector.PlatformTile, room, room.X + 3, room.Y + room.SizeY - 3, room.SizeX - 6, room.SizeY - 7, False, False, Nothing, False, False)
@@ -648,11 +648,11 @@ tryAgain:
 
                 ' Each pool is drawn only when both its depth and its width are at least 3.
                 If maxD >= 3 And maxL >= 3 Then
-                    sector.MakePool(sector.BasicFloor, sector.BasicFloor, ns, room.X, room.Y + room.SizeY - maxD, maxL, maxD, maxD - 2, room.ItemsRequired.Contains(ITEM_TYPE.BIG_SWIM_SUIT) = False, True)
+                    sector.MakePool(sector.BasicFloor, sector.BasicFloor, secondaryLiquid, room.X, room.Y + room.SizeY - maxD, maxL, maxD, maxD - 2, room.ItemsRequired.Contains(ITEM_TYPE.BIG_SWIM_SUIT) = False, True)
                 End If
 
                 If maxL < room.SizeX And maxDR >= 3 And maxR >= 3 Then
-                    sector.MakePool(sector.BasicFloor, sector.BasicFloor, ns, room.X + room.SizeX - maxR, room.Y + room.SizeY - maxDR, maxR, maxDR, maxDR - 2, room.ItemsRequired.Contains(ITEM_TYPE.BIG_SWIM_SUIT) = False, False)
+                    sector.MakePool(sector.BasicFloor, sector.BasicFloor, secondaryLiquid, room.X + room.SizeX - maxR, room.Y + room.SizeY - maxDR, maxR, maxDR, maxDR - 2, room.ItemsRequired.Contains(ITEM_TYPE.BIG_SWIM_SUIT) = False, False)
                     sector.MakePlatforms(sector.PlatformTile, room, (room.X + room.SizeX) - maxR + 2, (room.Y + room.SizeY) - maxDR - 1, maxR - 4, room.SizeY - maxDR - 4, False, False, Nothing, False, True)
                 End If
 

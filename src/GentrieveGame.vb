@@ -242,17 +242,17 @@ Public Class GentrieveGame
         End If
         If EndGameTimer < ENDGAME_START_EXPLOSIONS And EndGameTimer >= 0 Then
             If Rand.Next(0, ENDGAME_EXPLOSION_CHANCE) = 0 Then
-                Dim ts, [is] As Integer
+                Dim tileX, tileY As Integer
                 ' This needs at least one non-solid tile in the current room, or the loop keeps
                 ' drawing.
                 Do
-                    ts = Rand.Next(LoadedSector.CurrentRoom.X, LoadedSector.CurrentRoom.X + LoadedSector.CurrentRoom.SizeX)
-                    [is] = Rand.Next(LoadedSector.CurrentRoom.Y, LoadedSector.CurrentRoom.Y + LoadedSector.CurrentRoom.SizeY)
-                Loop Until LoadedSector.GetTile(ts, [is]).Type <> TILE_TYPE.SOLID
+                    tileX = Rand.Next(LoadedSector.CurrentRoom.X, LoadedSector.CurrentRoom.X + LoadedSector.CurrentRoom.SizeX)
+                    tileY = Rand.Next(LoadedSector.CurrentRoom.Y, LoadedSector.CurrentRoom.Y + LoadedSector.CurrentRoom.SizeY)
+                Loop Until LoadedSector.GetTile(tileX, tileY).Type <> TILE_TYPE.SOLID
                 ' Tile indices are turned into world units at the tile centre: tiles are 50 wide,
                 ' so tile 4 maps to 225.
-                PlaySound("lowquickboom", (ts * TILE_SIZE) + 25, ([is] * TILE_SIZE) + 25, 0.975, 0.5)
-                GTProjectile.CauseExplosion((ts * TILE_SIZE) + 25, ([is] * TILE_SIZE) + 25, 4, 1, WEAPON_TYPE.BOUNCY_ELECTRIC_SHOT, 0, 0, SHOT_TARGET.EVERYONE)
+                PlaySound("lowquickboom", (tileX * TILE_SIZE) + 25, (tileY * TILE_SIZE) + 25, 0.975, 0.5)
+                GTProjectile.CauseExplosion((tileX * TILE_SIZE) + 25, (tileY * TILE_SIZE) + 25, 4, 1, WEAPON_TYPE.BOUNCY_ELECTRIC_SHOT, 0, 0, SHOT_TARGET.EVERYONE)
             End If
         End If
         ' The timer is decremented before it is tested, so it passes -1 exactly once and the death
