@@ -1253,8 +1253,8 @@ yOffsetEnd:
         result.RoomsToItem = RoomsPerItem
         result.StartItem = _startItem
         unsorteditems.Remove(result.StartItem)
-        Dim unsortedlist As List(Of ITEM_TYPE) = result.GetSortedItemList(unsorteditems)
-        For Each sortedItem In unsortedlist
+        Dim sortedItems As List(Of ITEM_TYPE) = result.GetSortedItemList(unsorteditems)
+        For Each sortedItem In sortedItems
             result.ItemsLeftToGenerate.Add(sortedItem)
             result.ListOfItemsUsed.Add(sortedItem)
         Next

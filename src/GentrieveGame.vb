@@ -282,7 +282,7 @@ Public Class GentrieveGame
     End Sub
 
     Public Sub MoveToNewSector(ByVal sectorIndex As Integer, ByVal NewX As Double, ByVal NewY As Double)
-        Dim tmpPosition As GTRoom = LoadedSector.CurrentRoom
+        Dim oldRoom As GTRoom = LoadedSector.CurrentRoom
         ' The player is removed from the old sector before LoadedSector is replaced, since
         ' RemoveFrom needs the old reference.
         PlayerActor.RemoveFrom(LoadedSector)
@@ -295,7 +295,7 @@ Public Class GentrieveGame
         ' CurrentRoom is carried over from the old sector. That room does not hold the player in
         ' the new sector, so the next UpdateCamera calls SwitchRoom with it as oldRoom, which
         ' freezes the old sector's room and records its LastVisit there.
-        LoadedSector.CurrentRoom = tmpPosition
+        LoadedSector.CurrentRoom = oldRoom
     End Sub
 
     Public Sub Render()
