@@ -629,7 +629,7 @@ Public Class GTActor
                     Me._chargeSprite.X = GTProjectile.GetFirePositionX(Me, targetX, targetY)
                     Me._chargeSprite.Y = GTProjectile.GetFirePositionY(Me, targetX, targetY)
                     'The size grows with the charge of the shot
-                    Me._chargeSprite.Sprite.UpdateSize(SHOT_SIZE + ((Me.ChargedShot - 1) * 4) * 2, SHOT_SIZE + ((Me.ChargedShot - 1) * 4) * 2)
+                    Me._chargeSprite.Sprite.UpdateSize(SHOT_SIZE + ((Me.ChargedShot - 1) * CHARGE_SIZE), SHOT_SIZE + ((Me.ChargedShot - 1) * CHARGE_SIZE))
                     'Tint the charge to the weapon's color
                     Me._chargeSprite.Sprite.Tint = GTSprite.GetWeaponTintColor(abil.ProvidesWeapon)
                     'Bound the fade to begin at full brightness
